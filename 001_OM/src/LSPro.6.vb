@@ -1,0 +1,160 @@
+Imports System.Data.Entity
+
+Imports OM.LinkServerPro
+
+Partial Public Class LSPro
+#Region "User"
+    Shared Function GetAllUsers(ByVal accessToken As String) As User()
+        Dim requester As Integer
+        Dim msg As String = requester
+        If ValidateAccessToken(accessToken, msg, False) = False Then Return Nothing
+        requester = msg
+        Dim shipper As User = GetUser(requester)
+        Dim dbSystemUsers As User()
+        Using db As New OMLSEntities
+            Dim u = From uu In db.om_user_master
+                    Join g In db.om_group_master On uu.group_id Equals g.group_id
+                    Where (uu.group_id > 0)
+                    Select New User With
+                           {
+                               .UserID = uu.user_id,
+                               .DisplayName = uu.display_name,
+                               .GroupId = uu.group_id,
+                               .GroupName = g.name, 'temp this time. Event two or more record
+                               .UserName = uu.login_name,
+                               .GenderName = uu.gender,
+                               .Email = uu.email,
+                               .Phone = uu.mobile_phone,
+                               .TempFilterType = g.filter_type, 'temp. should run manual to update value
+                               .RoleName = uu.role,
+                               .CreatedDate = uu.created_date,
+                               .ClusterLinkserverID = If(uu.cluster_linkserver_id.HasValue = True, uu.cluster_linkserver_id, 0)
+                           }
+
+            Dim cuteUser = From uu In db.om_user_master
+                           Where (uu.group_id = 0) 'Trường hợp admin có group_id = 0 nhưng cần lấy để nhắn tin thảo luận
+                           Select New User With
+                            {
+                                .UserID = uu.user_id,
+                                .DisplayName = uu.display_name,
+                                .GroupId = uu.group_id,
+                                .GroupName = "", 'temp this time. Event two or more record
+                                .UserName = uu.login_name,
+                                .GenderName = uu.gender,
+                                .Email = uu.email,
+                                .Phone = uu.mobile_phone,
+                                .TempFilterType = "",
+                                .RoleName = uu.role,
+                                .CreatedDate = uu.created_date,
+                                .ClusterLinkserverID = If(uu.cluster_linkserver_id.HasValue = True, uu.cluster_linkserver_id, 0)
+                            }
+
+            dbSystemUsers = u.Union(cuteUser).OrderBy(Function(m) m.DisplayName).ToArray()
+
+            GetAllUsers = GetFilterUsers(shipper, dbSystemUsers)
+        End Using
+    End Function
+    Shared Sub UpdateUser(ByVal accessToken As String, ByVal userKey As String, ByVal user As User)
+        If IsAdminOrManagerUser(accessToken) = False Then
+            Throw New LSProException("Invalid Authentication")
+        Else
+            UpdateUser(userKey, user)
+        End If
+    End Sub
+    Shared Function ChangePassword(ByVal accessToken As String, ByVal userKey As String, ByVal password As String) As Boolean
+        If IsAdminOrManagerUser(accessToken) = False Then
+            Throw New LSProException("Invalid Authentication")
+        Else
+            ChangePassword = ChangePassword(userKey, password)
+        End If
+    End Function
+    Shared Function DeleteUser(ByVal accessToken As String, ByVal userKey As String) As Boolean
+        Dim shipperID As Integer
+        Try
+            If IsAdminOrManagerUser(accessToken) = False Then Throw New LSProException("Invalid Authentication")
+            shipperID = GetUserID(userKey)
+            Using db As New OMLSEntities
+                Dim userDb As om_user_master = db.om_user_master.Where(Function(u) u.user_id = shipperID).FirstOrDefault
+                If Not userDb Is Nothing Then
+                    If userDb.role = "A" Then Throw New LSProException("Admin role user can not be deleted.")
+
+                    db.om_user_master.Remove(userDb)
+                    db.SaveChanges()
+
+                    OLSPROSERVICE.ChangeUser(OM.LinkServerPro.UserState.DeleteUser, userDb.user_id)
+
+                    Return True
+
+                End If
+            End Using
+        Catch ex As Exception
+            WriteLog("DeleteUser: " & ex.Message)
+        End Try
+
+    End Function
+    Shared Function GetUser(ByVal accessToken As String, ByVal userKey As String) As User
+        Try
+            Dim msg As String = ""
+            If ValidateAccessToken(accessToken, msg, False) = False Then Return Nothing
+            Return GetUser(GetUserID(userKey))
+        Catch ex As Exception
+            WriteLog("GetUser: " & ex.Message)
+        End Try
+
+    End Function
+    ''' <summary>
+    ''' Note: Why i use this func is use to online status on device.
+    '''       Do not use this func for other
+    ''' </summary>
+    ''' <remarks>Note: Do not edit this func</remarks>
+    Shared Function GetOnlineUsers(ByVal accessToken As String) As User()
+        Dim requester As Integer
+        Dim users As User() = Nothing
+        Dim onlineStatus As String = Nothing
+        Dim isOnlineMobile = True
+        Try
+            If ValidateAccessToken(accessToken, requester, isOnlineMobile) = False Then Return Nothing
+
+            If isOnlineMobile = True Then
+                onlineStatus = OLSPROSERVICE.Process(New Message(accessToken, ServicePackage.GetSystemUsers, "", ""))
+
+                If String.IsNullOrEmpty(onlineStatus) Then Return Nothing
+
+                Dim loggedUsers = Split(onlineStatus, vbLf)
+                users = New User(loggedUsers.Length - 1) {}
+                Dim strOnline As String()
+                Dim userkey As String
+                For index As Int16 = 0 To loggedUsers.Length - 1
+                    Try
+                        If String.IsNullOrEmpty(loggedUsers(index)) Then Continue For
+                        strOnline = Split(loggedUsers(index), "^")
+                        userkey = EncryptUserKey(strOnline(0).ToString)
+                        users(index) = New User With
+                                                {
+                                                        .UserKey = userkey,
+                                                        .DisplayName = strOnline(1),
+                                                        .Gender = CType(IIf(strOnline(2) = "M", Gender.Male, Gender.Female), Gender),
+                                                        .GroupName = strOnline(3),
+                                                        .UserStatus = GetStatus(strOnline(4)),
+                                                        .PersonalStatus = strOnline(5)
+                                                }
+                    Catch ex As Exception
+                        WriteLog("GetOnlineUsers For: " & ex.Message & " :: " & loggedUsers(index))
+                        Continue For
+                    End Try
+
+                Next
+
+            Else
+                Dim requestUser = GetUser(requester)
+                Dim dbUsers = GetUsers(True)
+                users = GetFilterUsers(requestUser, dbUsers)
+            End If
+        Catch ex As Exception
+            WriteLog("GetOnlineUsers: " & ex.Message)
+        End Try
+        Return users
+    End Function
+
+#End Region
+End Class
