@@ -7,6 +7,7 @@ Module CacheExtensions
     ''' <param name="key">Cache key</param>
     ''' <param name="acquire">Function to load item if it's not in the cache yet</param>
     ''' <returns>Cached item</returns>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function [Get](Of T)(cacheManager As ICacheManager, key As String, acquire As Func(Of T)) As T
         Return [Get](Of T)(cacheManager, key, 60, acquire)
     End Function
@@ -20,6 +21,7 @@ Module CacheExtensions
     ''' <param name="cacheTime">Cache time in minutes</param>
     ''' <param name="acquire">Function to load item if it's not in the cache yet</param>
     ''' <returns>Cached item</returns>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function [Get](Of T)(cacheManager As ICacheManager, key As String, cacheTime As Integer, acquire As Func(Of T)) As T
         If cacheManager.IsSet(key) Then
             Return cacheManager.[Get](Of T)(key)

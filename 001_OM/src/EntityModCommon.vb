@@ -12,19 +12,21 @@ Module EntityModCommon
     End Function
 
     Private Function CreateConnection() As DbConnection
-        If DATABASETYPE = "D" Then
-            Return New System.Data.Entity.Infrastructure.SqlCeConnectionFactory("System.Data.SqlServerCe.4.0").CreateConnection(CONNECTIONSTRING)
+        If Not _charSetAliased Then
+            ' MariaDB reports utf8mb3, a name connector 6.9.5 does not know: alias it to utf8 once.
+            Dim charSetMap = GetType(MySql.Data.MySqlClient.MySqlConnection).Assembly.GetType("MySql.Data.MySqlClient.CharSetMap")
+            Runtime.CompilerServices.RuntimeHelpers.RunClassConstructor(charSetMap.TypeHandle)
+            Dim mapping = charSetMap.GetField("mapping", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).GetValue(Nothing)
+            mapping("utf8mb3") = mapping("utf8")
+            _charSetAliased = True
         End If
-        Return New SqlConnectionFactory().CreateConnection(CONNECTIONSTRING)
+        Return New MySql.Data.MySqlClient.MySqlConnection(CONNECTIONSTRING)
     End Function
+    Private _charSetAliased As Boolean
 
 
     Private Function CreateCompiledModel() As DbCompiledModel
-        If DATABASETYPE = "D" Then
-
-            Return GetBuilder.Build(New System.Data.Entity.Infrastructure.DbProviderInfo("System.Data.SqlServerCe.4.0", "4.0")).Compile()
-        End If
-        Return GetBuilder.Build(New System.Data.Entity.Infrastructure.DbProviderInfo("System.Data.SqlClient", "2000")).Compile()
+        Return GetBuilder.Build(New System.Data.Entity.Infrastructure.DbProviderInfo("MySql.Data.MySqlClient", "5.6")).Compile()
 
     End Function
 
@@ -36,7 +38,6 @@ Module EntityModCommon
         builder.Configurations.Add(New om_user_master_map())
         builder.Configurations.Add(New om_group_restriction_map())
         builder.Configurations.Add(New om_user_status_map())
-        builder.Conventions.Remove(Of IncludeMetadataConvention)()
 
         Return builder
     End Function

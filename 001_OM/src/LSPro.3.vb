@@ -33,11 +33,11 @@ Partial Public Class LSPro
 
                 If result IsNot Nothing Then
                     result.FilterGroupType = LSPro.GetGroupFilterType(result.TempFilterType)
-                    ' Keys are the names of master rows whose group_id matches a restriction row.
+                    ' Keys are the group keys of the restricted groups, as GetFilterUsers compares them.
                     ' An empty array means there are no restriction rows.
                     result.RestrictionGroupKeys = (From r In result.IRestrictionGroups
-                                                   Join g In db.om_group_master On r.group_id Equals g.group_id
-                                                   Select g.name).ToArray
+                                                   Join g In db.om_group_master On r.restriction_group_id Equals g.group_id
+                                                   Select EncryptGroupKey(g.group_id)).ToArray
                 End If
 
                 Return result
@@ -176,7 +176,7 @@ Partial Public Class LSPro
                 groupEntity.name = groupName
                 groupEntity.filter_type = LSPro.GetGroupFilterType(filterGroupType)
 
-                db.Entry(groupEntity).State = System.Data.EntityState.Modified
+                db.Entry(groupEntity).State = System.Data.Entity.EntityState.Modified
                 db.SaveChanges()
 
                 ' Restrictions and the user refresh run only after the rename has been saved.

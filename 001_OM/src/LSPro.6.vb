@@ -156,5 +156,60 @@ Partial Public Class LSPro
         Return users
     End Function
 
+
+    Private Shared Function GetUserID(ByVal userKey As String) As Integer
+        Dim uid = DecrptUserKey(userKey)
+        If String.IsNullOrEmpty(uid) Then Return 0
+        Return CInt(Val(uid.Split("_"c)(1)))
+    End Function
+    Private Shared Function GetUser(ByVal userID As Integer) As User
+        Return GetUser(Function(u) u.user_id = userID)
+    End Function
+    Private Shared Function GetUser(ByVal userName As String) As User
+        Return GetUser(Function(u) u.login_name = userName)
+    End Function
+    Private Shared Function GetUser(ByVal where As Linq.Expressions.Expression(Of Func(Of om_user_master, Boolean))) As User
+        Using db As New OMLSEntities
+            Dim foundUser = (From u In db.om_user_master.Where(where)
+                             Group Join g In db.om_group_master On u.group_id Equals g.group_id Into gg = Group
+                             From g In gg.DefaultIfEmpty()
+                             Select New User With {.UserID = u.user_id, .DisplayName = u.display_name, .GroupId = u.group_id, .GroupName = g.name, .TempFilterType = g.filter_type, .GenderName = u.gender, .UserName = u.login_name, .Password = u.password, .RoleName = u.role, .Email = u.email, .Phone = u.mobile_phone, .CreatedDate = u.created_date}).FirstOrDefault()
+            If foundUser Is Nothing Then Return Nothing
+            AssignGenderAndRole(foundUser)
+            foundUser.FilterType = GetGroupFilterType(foundUser.TempFilterType)
+            foundUser.UserKey = EncryptUserKey(foundUser.UserID)
+            Return foundUser
+        End Using
+    End Function
+    Private Shared Sub UpdateUser(ByVal userKey As String, ByVal user As User)
+        Dim userID = GetUserID(userKey)
+        Using db As New OMLSEntities
+            Dim userDb = db.om_user_master.Where(Function(u) u.user_id = userID).FirstOrDefault()
+            If userDb Is Nothing Then Throw New LSProException("Invalid User")
+            If Not String.IsNullOrEmpty(user.Email) AndAlso Not RegularExpressionHelper.IsEmail(user.Email) Then Throw New LSProException(LSProException.CreateUserStatus.InvalidEmail)
+            If Not String.IsNullOrEmpty(user.GroupName) Then
+                userDb.group_id = GetGroupID(user.GroupName)
+                If userDb.group_id <= 0 Then Throw New LSProException(LSProException.CreateUserStatus.InvalidGroupName)
+            End If
+            If Not String.IsNullOrEmpty(user.DisplayName) Then userDb.display_name = user.DisplayName
+            userDb.email = user.Email
+            userDb.mobile_phone = user.Phone
+            userDb.gender = If(user.Gender = Gender.Female, "F", "M")
+            If userDb.role <> "A" Then userDb.role = If(user.IsManager, "M", "U")
+            db.SaveChanges()
+        End Using
+        OLSPROSERVICE.ChangeUser(OM.LinkServerPro.UserState.UpdateUser, userID)
+    End Sub
+    Private Shared Function ChangePassword(ByVal userKey As String, ByVal password As String) As Boolean
+        Dim userID = GetUserID(userKey)
+        Using db As New OMLSEntities
+            Dim userDb = db.om_user_master.Where(Function(u) u.user_id = userID).FirstOrDefault()
+            If userDb Is Nothing Then Return False
+            userDb.password = Md5AddSecret(password)
+            db.SaveChanges()
+            Return True
+        End Using
+    End Function
+
 #End Region
 End Class

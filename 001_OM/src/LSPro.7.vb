@@ -228,7 +228,7 @@ Partial Public Class LSPro
                 .photo = filename
             End With
 
-            context.Entry(user).State = Data.EntityState.Modified
+            context.Entry(user).State = Data.Entity.EntityState.Modified
             context.SaveChanges()
         End Using
     End Sub

@@ -151,7 +151,7 @@ Partial Public Class LSPro
                         Dim packetReceive = Func.DeserializePacketWithoutCmd(returnstr)
 
                         Dim timestamp As String = EncryptUserKey(u.UserID)
-                        accessToken = New OMLogin(LinkServerPro.LoginStatus.Success, packetReceive.Data1, _
+                        accessToken = New OMLogin(LoginStatus.Success, packetReceive.Data1, _
                                                   packetReceive.Data4, timestamp, packetReceive.Data5, IIf(packetReceive.Data6 = "M", OM.Gender.Male, OM.Gender.Female))
                     End If
                 End If

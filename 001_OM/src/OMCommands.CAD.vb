@@ -93,6 +93,12 @@ Public Class Commands
       Buzz = 15
 
       NoOperation = 16
+      GetOnlineUsers = 17
+      GetOnlineUserCount = 18
+   End Enum
+
+   Public Enum CommandList As UInt16
+      SendLogin = 19
    End Enum
 
    Friend Enum MESSAGE_TYPE As UInt16
@@ -106,3 +112,7 @@ Public Class Commands
       OFFLINE_MESSAGE = 17
    End Enum
 End Class
+
+Public Enum ServicePackage As UInt16
+   GetSystemUsers = 20
+End Enum

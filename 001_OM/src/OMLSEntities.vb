@@ -1,3 +1,4 @@
+<Data.Entity.DbConfigurationType(GetType(MySql.Data.Entity.MySqlEFConfiguration))>
 Friend Class OMLSContext
     Inherits Data.Entity.DbContext
 

@@ -49,21 +49,20 @@ Module modCommon
 
     Private Function SqlServerConnectionString(HostName As String, DataBase As String, UserName As String,
                                                 PassWord As String) As String
-        Dim Builder As New SqlConnectionStringBuilder
-        Builder.DataSource = HostName
-        Builder.InitialCatalog = DataBase
+        Dim Builder As New MySql.Data.MySqlClient.MySqlConnectionStringBuilder
+        Builder.Server = HostName
+        Builder.Database = DataBase
         Builder.UserID = UserName
         Builder.Password = PassWord
-        Builder.IntegratedSecurity = False
-        Builder.MultipleActiveResultSets = True
+        Builder.PersistSecurityInfo = True
         Return Builder.ToString
     End Function
 
+    ''' <summary>
+    ''' The built-in database is database OMLs on the MariaDB server of this machine.
+    ''' </summary>
     Private Function SqlCEConnectionString(dbPath As String) As String
-        Dim Builder As New SqlConnectionStringBuilder
-        Builder.DataSource = dbPath
-        Builder.Password = "DB_PASSWORD"
-        Return Builder.ToString
+        Return SqlServerConnectionString("localhost", "OMLs", "om", "DB_PASSWORD")
     End Function
  
 End Module
