@@ -97,6 +97,9 @@ Public Class WinListener
                         AppendFile("*** Error in validate connection: " & exVal.Message)
                     End Try
 
+                    ' Sends are asynchronous (under Mono they start later), so the close waits up to 2 s for the message to go out.
+                    Dim waitUntil As Date = Now.AddSeconds(2)
+                    Do While sock.WriteQueueCount() > 0 AndAlso Now < waitUntil : Threading.Thread.Sleep(10) : Loop
                     Try
                         sock.CloseConnection()
                     Catch exClose As Exception

@@ -82,7 +82,7 @@ Public Class WinSocket
                     Call ReceiveCallBackProcessing(m)
                 End If
                 If (recvBuffer.Size > 1024) Then recvBuffer.Dispose()
-                Call ReceiveBegin()
+                If (intCount > 0) Then Call ReceiveBegin()
             End If
 
         Catch ex As Exception
