@@ -6,6 +6,7 @@ need=()
 command -v mono >/dev/null || need+=(mono-complete)
 command -v Xvfb >/dev/null || need+=(xvfb xauth)
 command -v mariadbd >/dev/null || need+=(mariadb-server)
+command -v slapd >/dev/null || need+=(slapd ldap-utils)
 if [ ${#need[@]} -gt 0 ]; then
   apt-get update
   DEBIAN_FRONTEND=noninteractive apt-get install -y "${need[@]}"
@@ -23,3 +24,11 @@ if ! mariadb-admin ping >/dev/null 2>&1; then
   for i in $(seq 30); do mariadb-admin ping >/dev/null 2>&1 && break; sleep 1; done
 fi
 mariadb -e "CREATE USER IF NOT EXISTS 'om'@'localhost' IDENTIFIED BY 'DB_PASSWORD'; GRANT ALL ON *.* TO 'om'@'localhost'; FLUSH PRIVILEGES;"
+# A display for the Windows Forms program and its tests (Xvfb when there is none).
+if [ -z "$DISPLAY" ]; then
+  export DISPLAY=:99
+  pgrep -f "Xvfb :99" >/dev/null || (Xvfb :99 -screen 0 1280x900x24 >/dev/null 2>&1 &)
+  sleep 1
+fi
+# The sc command of the Services view: the stand-in in stubs/sc.
+export PATH="$PWD/stubs/sc:$PATH"

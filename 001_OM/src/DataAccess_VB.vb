@@ -488,3 +488,139 @@ Class om_user_status
 
     Private m_status_date As Nullable(Of DateTime)
 End Class
+
+Class om_cluster_linkserver
+    Public Property cluster_linkserver_id() As Integer
+        Get
+            Return m_cluster_linkserver_id
+        End Get
+        Set(value As Integer)
+            m_cluster_linkserver_id = value
+        End Set
+    End Property
+
+    Private m_cluster_linkserver_id As Integer
+
+    Public Property linkserver_ip() As String
+        Get
+            Return m_linkserver_ip
+        End Get
+        Set(value As String)
+            m_linkserver_ip = value
+        End Set
+    End Property
+
+    Private m_linkserver_ip As String
+
+    Public Property unique_identification_name() As String
+        Get
+            Return m_unique_identification_name
+        End Get
+        Set(value As String)
+            m_unique_identification_name = value
+        End Set
+    End Property
+
+    Private m_unique_identification_name As String
+
+    Public Property user_type() As String
+        Get
+            Return m_user_type
+        End Get
+        Set(value As String)
+            m_user_type = value
+        End Set
+    End Property
+
+    Private m_user_type As String
+
+    Public Property accept_all_users() As Nullable(Of Boolean)
+        Get
+            Return m_accept_all_users
+        End Get
+        Set(value As Nullable(Of Boolean))
+            m_accept_all_users = value
+        End Set
+    End Property
+
+    Private m_accept_all_users As Nullable(Of Boolean)
+
+    Public Property login_success() As Nullable(Of Boolean)
+        Get
+            Return m_login_success
+        End Get
+        Set(value As Nullable(Of Boolean))
+            m_login_success = value
+        End Set
+    End Property
+
+    Private m_login_success As Nullable(Of Boolean)
+
+    Public Property status_message() As String
+        Get
+            Return m_status_message
+        End Get
+        Set(value As String)
+            m_status_message = value
+        End Set
+    End Property
+
+    Private m_status_message As String
+
+    Public Property available_new_user() As Nullable(Of Boolean)
+        Get
+            Return m_available_new_user
+        End Get
+        Set(value As Nullable(Of Boolean))
+            m_available_new_user = value
+        End Set
+    End Property
+
+    Private m_available_new_user As Nullable(Of Boolean)
+End Class
+
+Class om_cluster_share_user
+    Public Property share_user_id() As Integer
+        Get
+            Return m_share_user_id
+        End Get
+        Set(value As Integer)
+            m_share_user_id = value
+        End Set
+    End Property
+
+    Private m_share_user_id As Integer
+
+    Public Property cluster_linkserver_id() As Integer
+        Get
+            Return m_cluster_linkserver_id
+        End Get
+        Set(value As Integer)
+            m_cluster_linkserver_id = value
+        End Set
+    End Property
+
+    Private m_cluster_linkserver_id As Integer
+
+    Public Property user_id() As Integer
+        Get
+            Return m_user_id
+        End Get
+        Set(value As Integer)
+            m_user_id = value
+        End Set
+    End Property
+
+    Private m_user_id As Integer
+
+    Public Property is_accepted() As Nullable(Of Boolean)
+        Get
+            Return m_is_accepted
+        End Get
+        Set(value As Nullable(Of Boolean))
+            m_is_accepted = value
+        End Set
+    End Property
+
+    Private m_is_accepted As Nullable(Of Boolean)
+End Class

@@ -89,7 +89,7 @@ Partial Public Class LSPro
 
                             ldapConnection = New DirectoryServices.DirectoryEntry(ldapPath, Login, password, DirectoryServices.AuthenticationTypes.Secure)
                             Try
-                                nativeObj = ldapConnection.NativeObject
+                                ldapConnection.RefreshCache()
                                 authen = True
                                 Exit For
                             Catch ex As Exception

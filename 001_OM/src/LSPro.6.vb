@@ -173,7 +173,7 @@ Partial Public Class LSPro
             Dim foundUser = (From u In db.om_user_master.Where(where)
                              Group Join g In db.om_group_master On u.group_id Equals g.group_id Into gg = Group
                              From g In gg.DefaultIfEmpty()
-                             Select New User With {.UserID = u.user_id, .DisplayName = u.display_name, .GroupId = u.group_id, .GroupName = g.name, .TempFilterType = g.filter_type, .GenderName = u.gender, .UserName = u.login_name, .Password = u.password, .RoleName = u.role, .Email = u.email, .Phone = u.mobile_phone, .CreatedDate = u.created_date}).FirstOrDefault()
+                             Select New User With {.UserID = u.user_id, .DisplayName = u.display_name, .GroupId = u.group_id, .GroupName = g.name, .TempFilterType = g.filter_type, .GenderName = u.gender, .UserName = u.login_name, .RoleName = u.role, .Email = u.email, .Phone = u.mobile_phone, .CreatedDate = u.created_date}).FirstOrDefault()
             If foundUser Is Nothing Then Return Nothing
             AssignGenderAndRole(foundUser)
             foundUser.FilterType = GetGroupFilterType(foundUser.TempFilterType)

@@ -405,9 +405,7 @@ Partial Public Class LSPro
                 Return False
             End If
 
-            SendMessage(accessToken, mode, String.Empty, message, String.Empty)
-
-            Return True
+            Return SendMessage(accessToken, mode, String.Empty, message, String.Empty)
         Catch ex As Exception
             WriteLog("SendMessage: " & ex.Message)
         End Try
@@ -425,9 +423,7 @@ Partial Public Class LSPro
                 Return False
             End If
 
-            SendMessage(accessToken, mode, toUserkey, message, String.Empty)
-
-            Return True
+            Return SendMessage(accessToken, mode, toUserkey, message, String.Empty)
         Catch ex As Exception
             WriteLog("SendMessage: " & ex.Message)
         End Try

@@ -27,7 +27,7 @@ Class MobiFunc
             Return encoding.GetString(ms.ToArray())
 
         Catch e As Exception
-            Return e.Message
+            Return String.Empty
 
         End Try
 

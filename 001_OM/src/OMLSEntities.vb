@@ -17,6 +17,10 @@ Friend Class OMLSContext
 
     Public Property om_group_restriction As Data.Entity.DbSet(Of om_group_restriction)
 
+    Public Property om_cluster_linkserver As Data.Entity.DbSet(Of om_cluster_linkserver)
+
+    Public Property om_cluster_share_user As Data.Entity.DbSet(Of om_cluster_share_user)
+
     Public Sub AddToom_client_settings(ByVal om_client_setting As om_client_settings)
         Me.om_client_settings.Add(om_client_setting)
     End Sub
@@ -44,6 +48,9 @@ Friend Class OMLSEntities
     Inherits OMLSContext
     Public Sub New()
         MyBase.New(CreateDbConnection, CreateDbModelBuilder)
+    End Sub
+    Public Sub New(connectionString As String)
+        MyBase.New(CreateDbConnection(connectionString), CreateDbModelBuilder)
     End Sub
 
 

@@ -47,7 +47,7 @@ Module modCommon
         End If
     End Sub
 
-    Private Function SqlServerConnectionString(HostName As String, DataBase As String, UserName As String,
+    Friend Function SqlServerConnectionString(HostName As String, DataBase As String, UserName As String,
                                                 PassWord As String) As String
         Dim Builder As New MySql.Data.MySqlClient.MySqlConnectionStringBuilder
         Builder.Server = HostName

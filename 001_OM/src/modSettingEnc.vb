@@ -2,7 +2,7 @@ Imports System.IO
 Imports System.Text
 Imports System.Security.Cryptography
 
-Module modSettingEnc
+Public Module modSettingEnc
 
     Public Function EncryptStr(vstrTextToBeEncrypted As String, vstrEncryptionKey As String) As String
         Dim byKey() As Byte

@@ -64,18 +64,19 @@ Public Class CSVImportExport
             Return Nothing
         End If
 
-        ' The text driver treats the folder as the database and the file name as the table.
-        ' HDR=Yes takes the first line as column names.
-        Dim connectionString As String = "Provider=Microsoft.Jet.OLEDB.4.0;" & _
-            "Data Source=" & Chr(34) & IO.Path.GetDirectoryName(filename) & Chr(34) & ";" & _
-            "Extended Properties='text;HDR=Yes';"
-        Using connection As New OleDbConnection(connectionString)
-            Using sqlQuery As New OleDbCommand("SELECT * FROM [" & IO.Path.GetFileName(filename) & "]", connection)
-                Using da As New OleDbDataAdapter()
-                    da.SelectCommand = sqlQuery
-                    da.Fill(dwmData, "Users")
-                End Using
-            End Using
+        ' The first line gives the column names; every field is read as text.
+        Dim table As DataTable = dwmData.Tables.Add("Users")
+        Using parser As New FileIO.TextFieldParser(filename)
+            parser.SetDelimiters(",")
+            parser.HasFieldsEnclosedInQuotes = True
+            If Not parser.EndOfData Then
+                For Each columnName As String In parser.ReadFields()
+                    table.Columns.Add(columnName)
+                Next
+            End If
+            While Not parser.EndOfData
+                table.Rows.Add(parser.ReadFields())
+            End While
         End Using
         Return dwmData.Tables(0)
     End Function

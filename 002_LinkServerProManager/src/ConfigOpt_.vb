@@ -2,7 +2,7 @@
 ''' Holds name/value settings in one shared DataSet saved as XML. Initialize must run before
 ''' SetOption or Store.
 ''' </summary>
-Public Class ConfigOpt_
+Public Class ConfigOpt
     Private Shared DSoptions As DataSet
     Private Shared mConfigFileName As String
     Public Shared ReadOnly Property ConfigFileName() As String

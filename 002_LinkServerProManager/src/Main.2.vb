@@ -420,16 +420,16 @@ Partial Public Class Main
 
 #Region "View Menu"
 
-    Private Sub ExitToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ExitToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ExitToolStripMenuItem.Click
         Me.Close()
     End Sub
 
-    Private Sub ToolBarToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub ToolBarToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles ToolBarToolStripMenuItem.Click
         ToolBarToolStripMenuItem.Checked = Not ToolBarToolStripMenuItem.Checked
         tStrip.Visible = ToolBarToolStripMenuItem.Checked
     End Sub
 
-    Private Sub StatusBarToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub StatusBarToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles StatusBarToolStripMenuItem.Click
         StatusBarToolStripMenuItem.Checked = Not StatusBarToolStripMenuItem.Checked
         StatusStrip.Visible = StatusBarToolStripMenuItem.Checked
     End Sub
@@ -440,10 +440,10 @@ Partial Public Class Main
         SplitContainer.Panel1Collapsed = Not FoldersToolStripMenuItem.Checked
     End Sub
 
-    Private Sub FoldersToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub FoldersToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles FoldersToolStripMenuItem.Click
         ToggleFoldersVisible()
     End Sub
-    Private Sub FoldersToolStripButton_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub FoldersToolStripButton_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles FoldersToolStripButton.Click
         ToggleFoldersVisible()
         Main_Resize(Nothing, Nothing)
     End Sub
@@ -457,7 +457,7 @@ Partial Public Class Main
 
 #Region "lstView event hanlding"
 
-    Private Sub lstView_ColumnClick(ByVal sender As Object, ByVal e As ColumnClickEventArgs)
+    Private Sub lstView_ColumnClick(ByVal sender As Object, ByVal e As ColumnClickEventArgs) Handles lstView.ColumnClick
         SortingListView(lstView, e)
     End Sub
 
@@ -499,7 +499,7 @@ Partial Public Class Main
         lst.Sort()
     End Sub
 
-    Private Sub lstView_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub lstView_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstView.DoubleClick
         Select Case lstView.Tag
             Case "GROUP"
                 mnuGroupEdit_Click(Nothing, Nothing)
@@ -508,7 +508,7 @@ Partial Public Class Main
         End Select
     End Sub
 
-    Private Sub lstView_ItemSelectionChanged(ByVal sender As Object, ByVal e As System.Windows.Forms.ListViewItemSelectionChangedEventArgs)
+    Private Sub lstView_ItemSelectionChanged(ByVal sender As Object, ByVal e As System.Windows.Forms.ListViewItemSelectionChangedEventArgs) Handles lstView.ItemSelectionChanged
         Dim IsSelected As Boolean
         Dim SelecteCount As Integer
         Dim item As ListViewItem
@@ -761,6 +761,28 @@ Partial Public Class Main
         _refreshTimer.Interval = 10000 'temporary set to 10000 until Link Server pro restart
     End Sub
 
+    ''' <summary>
+    ''' Installs the service through the sc command and starts it; True when it runs.
+    ''' </summary>
+    Private Function InstallService(ByVal name As String, ByVal displayName As String, ByVal description As String, ByVal exePath As String) As Boolean
+        If RunSc(String.Format("create ""{0}"" binPath= ""{1}"" DisplayName= ""{2}"" start= auto", name, exePath, displayName)) <> 0 Then Return False
+        RunSc(String.Format("description ""{0}"" ""{1}""", name, description))
+        Return RunSc(String.Format("start ""{0}""", name)) = 0
+    End Function
+
+    Private Sub UninstallService(ByVal name As String)
+        RunSc(String.Format("stop ""{0}""", name))
+        RunSc(String.Format("delete ""{0}""", name))
+    End Sub
+
+    Private Function RunSc(ByVal args As String) As Integer
+        Dim psi As New ProcessStartInfo("sc", args) With {.UseShellExecute = False, .CreateNoWindow = True}
+        Using p As Process = Process.Start(psi)
+            p.WaitForExit()
+            Return p.ExitCode
+        End Using
+    End Function
+
 #End Region   'Services context menu
 
 #Region "Toolbar Button"
@@ -775,7 +797,7 @@ Partial Public Class Main
 #End Region 'toolbar button
 
 #Region "Help menu"
-    Private Sub AboutToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub AboutToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AboutToolStripMenuItem.Click
         frmAbout.ShowDialog()
     End Sub
 #End Region 'Help menu

@@ -427,7 +427,7 @@ Partial Public Class Main
             STime = STime & Mid(pCode, InStr(1, pCode, "Z") + 3, 2) & ":"
             STime = STime & Mid(pCode, InStr(1, pCode, "Z") + 5, 2)
 
-            Today = DateAdd(DateInterval.Day, ddays, "Dec/05/2011")
+            Today = DateAdd(DateInterval.Day, ddays, #12/5/2011#)
             Today = Today & " " & STime
 
             Decode = Today
@@ -559,7 +559,7 @@ Partial Public Class Main
         btnInstallPlugin.Enabled = Not String.IsNullOrEmpty(txtPluginPath.Text)
     End Sub
 
-    Private Sub ContentsToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ContentsToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ContentsToolStripMenuItem.Click
         Dim help As String = Path.Combine(Path.GetDirectoryName(Application.ExecutablePath), "LinkServerPro.chm")
 
         If File.Exists(help) Then

@@ -116,14 +116,11 @@ Public Class frmDatabaseSettings
     End Function
 
     Private Function SqlServerConnectionString(ByVal HostName As String, ByVal DataBase As String, ByVal UserName As String, ByVal PassWord As String) As String
-        Dim builder As New SqlConnectionStringBuilder()
-        builder.DataSource = HostName
-        builder.InitialCatalog = DataBase
+        Dim builder As New MySql.Data.MySqlClient.MySqlConnectionStringBuilder()
+        builder.Server = HostName
+        builder.Database = DataBase
         builder.UserID = UserName
         builder.Password = PassWord
-        ' SQL Server authentication with the given user, not Windows authentication.
-        builder.IntegratedSecurity = False
-        builder.MultipleActiveResultSets = True
         Return builder.ToString()
     End Function
 
@@ -133,23 +130,23 @@ Public Class frmDatabaseSettings
         Try
             Dim retval As Boolean, errMsg As String = String.Empty
 
-            ' Only SqlException is caught here; other errors reach the outer handler, which
+            ' Only MySqlException is caught here; other errors reach the outer handler, which
             ' returns False.
             Try '--- Get our connection string
-                Using testConnection As New SqlConnection(SqlServerConnectionString(sqlConn, dbName, uName, passW))
+                Using testConnection As New MySql.Data.MySqlClient.MySqlConnection(SqlServerConnectionString(sqlConn, dbName, uName, passW))
                     ' open the connection
                     testConnection.Open()
                     retval = True
                     testConnection.Close()
                 End Using
 
-            Catch ex As SqlException
+            Catch ex As MySql.Data.MySqlClient.MySqlException
                 '--- Set friendly name
                 Select Case ex.Number
-                    ' SQL Server error 4060 cannot open the database, 18456 is a login failure.
-                    Case 4060
+                    ' MySQL error 1049 is an unknown database, 1045 is a login failure.
+                    Case 1049
                         errMsg = "Invalid Database"
-                    Case 18456
+                    Case 1045
                         errMsg = "Login Failed"
                     Case Else
                         errMsg = ex.Message

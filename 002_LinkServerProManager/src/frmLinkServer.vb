@@ -67,6 +67,36 @@ Public Class frmLinkServer
     End Function
 
 #Region "CANCEL / OK"
+    ''' <summary>
+    ''' Adds or updates the cluster link server with the local users shared with it; when editing,
+    ''' the remote users' acceptance and groups are saved too.
+    ''' </summary>
+    Private Sub btnOk_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+        If Not ValidateLinkserverIP() Then Return
+        Try
+            Dim userType As String = GetUserType()
+            Dim ls As New ClusterLinkServer With {.ClusterLinkserverID = CInt(Val(Me.Tag)), .LinkserverIP = Trim(txtLinkserverIP.Text),
+                                                  .UniqueIdentificationName = txtIdentificationName.Text, .UserType = userType,
+                                                  .AcceptAllUsers = chkAllUserAccept.Checked, .ShareUser = CollectShareUser(userType)}
+            If ls.ClusterLinkserverID > 0 Then
+                gLS.UpdateClusterLinkserver(ls)
+                SaveClusterUser()
+            Else
+                Me.Tag = gLS.AddClusterLinkserver(ls)
+            End If
+
+            ls = gLS.GetClusterLinkserver(CShort(Me.Tag))
+            SHAREUSER = If(userType = "A", "Local: All", String.Format("Local: {0}", ls.ShareUser.Count))
+            If ls.LoginSuccess Then
+                SHAREUSER &= If(ls.AcceptAllUsers, ", Remote: All", String.Format(", Remote: {0}", gLS.GetClusterUserList().Count(Function(x) x.ClusterLinkserverID = ls.ClusterLinkserverID)))
+            End If
+            Me.DialogResult = System.Windows.Forms.DialogResult.OK
+            Me.Close()
+        Catch ex As Exception
+            MsgBox(ex.Message)
+        End Try
+    End Sub
+
     Private Sub btnCancel_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCancel.Click
         Me.DialogResult = System.Windows.Forms.DialogResult.Cancel
         Me.Close()
@@ -370,6 +400,46 @@ Public Class frmLinkServer
 #End Region
 
 #Region "REMOTE CLUSTER USER"
+
+    ''' <summary>
+    ''' Fills dgvClusterUsers with this link server's remote users, in REMOTE_SHARE_USER column order.
+    ''' </summary>
+    Private Sub LoadClusterUsers()
+        Dim table As New DataTable()
+        For Each name As String In [Enum].GetNames(GetType(REMOTE_SHARE_USER))
+            table.Columns.Add(name, If(name = "Accept" OrElse name = "IsMemberUser", GetType(Boolean), If(name = "Group", GetType(Integer), GetType(Object))))
+        Next
+        For Each cu As ClusterUser In gLS.GetClusterUserList().Where(Function(x) x.ClusterLinkserverID = CInt(Val(Me.Tag)))
+            table.Rows.Add(cu.ClusterUserID, cu.UserID, cu.GroupName, cu.IsMemberUser, cu.IsMemberUser, cu.LoginName, cu.DisplayName, cu.GroupID, String.Empty, Nothing)
+        Next
+
+        Dim groups As New DataTable()
+        groups.Columns.Add("GroupID", GetType(Integer))
+        groups.Columns.Add("GroupName", GetType(String))
+        groups.Rows.Add(0, String.Empty)
+        For Each g As Group In GetGroupList()
+            groups.Rows.Add(g.GroupID, g.GroupName)
+        Next
+
+        dgvClusterUsers.AutoGenerateColumns = False
+        dgvClusterUsers.Columns.Clear()
+        For Each name As String In [Enum].GetNames(GetType(REMOTE_SHARE_USER))
+            Dim col As DataGridViewColumn
+            Select Case name
+                Case "Accept" : col = New DataGridViewCheckBoxColumn()
+                Case "Group" : col = New DataGridViewComboBoxColumn() With {.DataSource = groups, .ValueMember = "GroupID", .DisplayMember = "GroupName"}
+                Case "ErrorImage" : col = New DataGridViewImageColumn()
+                Case Else : col = New DataGridViewTextBoxColumn() With {.ReadOnly = True}
+            End Select
+            col.Name = name
+            If name <> "ErrorImage" Then col.DataPropertyName = name
+            col.HeaderText = If(name = "GroupName", "Remote Group", If(name = "ErrorMessage" OrElse name = "ErrorImage", " ", name))
+            col.Visible = Not (name = "ClusterUserID" OrElse name = "UserId" OrElse name = "IsMemberUser")
+            dgvClusterUsers.Columns.Add(col)
+        Next
+        dgvClusterUsers.DataSource = table
+    End Sub
+
 
     ''' <summary>
     ''' Rows are split by membership and acceptance. A user counts as accepted only with a non-zero

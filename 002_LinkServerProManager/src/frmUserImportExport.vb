@@ -554,7 +554,7 @@ Public Class frmUserImportExport
                         Dim mySearcher As New DirectorySearcher(entry)
                         mySearcher.SearchScope = SearchScope.Subtree
                         mySearcher.ReferralChasing = ReferralChasingOption.All
-                        mySearcher.Filter = "(&(objectClass=user)(objectCategory=person)(!userAccountControl:1.2.840.113556.1.4.803:=2))"
+                        mySearcher.Filter = "(&(objectClass=user)(objectCategory=person)(!(userAccountControl:1.2.840.113556.1.4.803:=2)))"
                         mySearcher.PropertiesToLoad.Add("samaccountname")
                         mySearcher.PropertiesToLoad.Add("displayname")
                         mySearcher.PropertiesToLoad.Add("department")

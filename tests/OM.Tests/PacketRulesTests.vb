@@ -1,4 +1,5 @@
 ' The packet and key rules that LSPro's messages rest on.
+<Collection("LSPro")>
 Public Class PacketRulesTests
 
     <Fact>
