@@ -24,6 +24,8 @@ if ! mariadb-admin ping >/dev/null 2>&1; then
   for i in $(seq 30); do mariadb-admin ping >/dev/null 2>&1 && break; sleep 1; done
 fi
 mariadb -e "CREATE USER IF NOT EXISTS 'om'@'localhost' IDENTIFIED BY 'DB_PASSWORD'; GRANT ALL ON *.* TO 'om'@'localhost'; FLUSH PRIVILEGES;"
+# The directory stand-in (slapd on 127.0.0.1:389).
+bash stubs/ldap/start.sh
 # A display for the Windows Forms program and its tests (Xvfb when there is none).
 if [ -z "$DISPLAY" ]; then
   export DISPLAY=:99

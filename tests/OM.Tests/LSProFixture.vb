@@ -16,7 +16,7 @@ Public Class LSProFixture
 
     Public Sub New()
         Directory.CreateDirectory(Dir)
-        Dim opts = "DatabaseType=C;SQLConnection=localhost;Database=OMLs_test;Username=om;LinkServerID=7;Passw=" & EncryptStr("DB_PASSWORD", "CONFIG_KEY_PLACEHOLDER") & ";CompanyName=" & EncryptStr("Test Company", "OM")
+        Dim opts = "DatabaseType=C;SQLConnection=localhost;Database=OMLs_test;Username=om;LinkServerID=7;Passw=" & EncryptStr("DB_PASSWORD", "CONFIG_KEY_PLACEHOLDER") & ";CompanyName=" & EncryptStr("Test Company", "OM") & ";LDAPHOSTNAME=localhost"
         File.WriteAllText(Path.Combine(Dir, "ls.cfg"), "<ConfigOpt>" & String.Concat(opts.Split(";"c).Select(Function(o) String.Format("<ConfigValues Name=""{0}"" Value=""{1}"" />", o.Split("="c)(0), o.Substring(o.IndexOf("=") + 1)))) & "</ConfigOpt>")
         Environment.CurrentDirectory = Dir
         Process.Start("mariadb", "-uom -pDB_PASSWORD -e ""DROP DATABASE IF EXISTS OMLs_test""").WaitForExit()
