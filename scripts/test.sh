@@ -4,4 +4,4 @@ set -e
 cd "$(dirname "$0")/.."
 source scripts/setup.sh
 dotnet build LinkServerPro.slnx
-dotnet test LinkServerPro.slnx --no-build
+dotnet test LinkServerPro.slnx --no-build -m:1

@@ -114,10 +114,11 @@ Partial Public Class Main
 
 
         ' An argument starting with "uninstall" stops the listed services and then closes the
-        ' console. mnuServiceStop_Click reloads the service list first when another view is
-        ' showing.
+        ' console. The services view is opened first when another view is showing (under Mono a
+        ' list that was never shown reports no selected rows).
         For Each tmpStr In System.Environment.GetCommandLineArgs()
             If tmpStr.StartsWith("uninstall") Then
+                If lstView.Tag <> "SERVICE" Then btnServices_Click(Nothing, Nothing)
                 Dim item As ListViewItem
                 For Each item In lstView.Items
                     item.Selected = True

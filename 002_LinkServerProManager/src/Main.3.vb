@@ -428,6 +428,8 @@ Partial Public Class Main
         ' CBool throws on text that is not a Boolean, so ChatLog must hold a value such as "true"
         ' or "false".
         chkLog.Checked = CBool(ConfigOpt.GetOption("ChatLog", "false"))
+        ' An unchanged Checked raises no CheckedChanged, so the fields are set to follow it here.
+        chkLog_CheckedChanged(Nothing, Nothing)
         txtLogPath.Text = ConfigOpt.GetOption("ChatLogPath", "")
 
         ' Only the exact value "Y" turns the chat server connection on. Anything else, including a
@@ -447,6 +449,7 @@ Partial Public Class Main
             chkADAuthentication.Checked = True
             txtLDAPHostName.Text = m
         End If
+        chkADAuthentication_CheckedChanged(Nothing, Nothing)
 
         ' An empty EncType means encryption is off, and "S" selects the system key. Any other
         ' non-empty value selects a custom key read from EncText.

@@ -286,7 +286,7 @@ Partial Public Class Main
                     iconCount += 1
                     ReDim Preserve imageArray(iconCount - 1)
                     imageArray(iconCount - 1) = Image.FromFile(logoPath)
-                    iml.Images.Add(CStr(iconCount), imageArray(iconCount - 1))
+                    iml.Images.Add(CStr(iconCount), CType(imageArray(iconCount - 1).Clone(), Image))
                     lvi = lstvPlugin.Items.Add(pluginName, iconCount)
                 Else
                     lvi = lstvPlugin.Items.Add(pluginName, 0)
@@ -465,10 +465,6 @@ Partial Public Class Main
                     Next
                 End If
             End If
-            If Not PluginUpdateServer Is Nothing Then
-                PluginUpdateServer.ShutDown()
-                PluginUpdateServer = Nothing
-            End If
         End If
         If InstallCompletedCount <= 0 Then
 
@@ -485,6 +481,11 @@ Partial Public Class Main
                 Call Me.ExecuteInstallAspx(pluginName, instlPath)
                 InstallCompletedCount += 1
             End If
+        End If
+        ' Shut down here, after the updates or the copy, so the next install starts its own server on the port it checked.
+        If Not PluginUpdateServer Is Nothing Then
+            PluginUpdateServer.ShutDown()
+            PluginUpdateServer = Nothing
         End If
 
         Return True

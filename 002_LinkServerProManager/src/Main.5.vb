@@ -48,6 +48,8 @@ Partial Public Class Main
 
             dinfo = New IO.DirectoryInfo(ChatLogPath)
             subDirectories = dinfo.GetDirectories()
+            ' Windows lists the day folders by name; other file systems do not, so sort them.
+            Array.Sort(subDirectories, Function(a, b) String.CompareOrdinal(a.Name, b.Name))
 
             dt = New DataTable
             dt.Columns.Add("Logtime")

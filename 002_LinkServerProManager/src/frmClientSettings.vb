@@ -79,8 +79,9 @@ Public Class frmClientSettings
     Private Sub LoadIdle()
         Dim dt As New DataTable()
         Dim row As DataRow
-        ' Untyped columns hold the values 5, 10, 15 and 20 as strings.
-        dt.Columns.Add("V")
+        ' The value column holds 5, 10, 15 and 20 as integers, so SelectedValue = IdleMinutes finds
+        ' them (Mono's ComboBox compares with Equals, not converting); the text column holds strings.
+        dt.Columns.Add("V", GetType(Integer))
         dt.Columns.Add("T")
         For i As Integer = 5 To 20 Step 5
             row = dt.NewRow()

@@ -142,9 +142,10 @@ Public Class frmDatabaseSettings
 
             Catch ex As MySql.Data.MySqlClient.MySqlException
                 '--- Set friendly name
-                Select Case ex.Number
-                    ' MySQL error 1049 is an unknown database, 1045 is a login failure.
-                    Case 1049
+                ' MySql.Data reports the server's error on the InnerException of its own.
+                Select Case If(TryCast(ex.InnerException, MySql.Data.MySqlClient.MySqlException), ex).Number
+                    ' MySQL error 1049 is an unknown database (1044 one the user may not open), 1045 is a login failure.
+                    Case 1049, 1044
                         errMsg = "Invalid Database"
                     Case 1045
                         errMsg = "Login Failed"

@@ -26,6 +26,8 @@ Public Class frmHideOfflineUsers
         ' Only the designer columns are kept, filled through their DataPropertyName.
         HideOfflineUsersList.AutoGenerateColumns = False
         HideOfflineUsersList.DataSource = _HideOfflineUsers
+        ' Mono raises no RowsAdded for bound rows, so the icons are drawn here once.
+        HideOfflineUsersList_RowsAdded(Nothing, Nothing)
         _WindowLoaded = True
         Me.Cursor = Cursors.Default
     End Sub
@@ -63,10 +65,12 @@ Public Class frmHideOfflineUsers
         If _WindowLoaded Then
             Dim dr As DataGridViewRow = HideOfflineUsersList.Rows(e.RowIndex)
             If dr.Cells(GridColHideOfflineUsers.Name).Value = "All" Then
-                ' Every row, including "All" itself, takes the value of the "All" checkbox.
+                ' Every row, including "All" itself, takes the value of the "All" checkbox. Only
+                ' changed cells are set: Mono raises CellValueChanged on every set, which would
+                ' re-enter here without end.
                 Dim _hide As Boolean = CBool(dr.Cells(GridColHideOfflineUsers.HideOffline).Value)
                 For Each wk As DataGridViewRow In HideOfflineUsersList.Rows
-                    wk.Cells(GridColHideOfflineUsers.HideOffline).Value = _hide
+                    If CBool(wk.Cells(GridColHideOfflineUsers.HideOffline).Value) <> _hide Then wk.Cells(GridColHideOfflineUsers.HideOffline).Value = _hide
                 Next
             End If
         End If

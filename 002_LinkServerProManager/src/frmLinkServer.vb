@@ -527,6 +527,13 @@ Public Class frmLinkServer
                 e.CellStyle.BackColor = Color.FromKnownColor(KnownColor.ControlLight)
             Case REMOTE_SHARE_USER.ErrorMessage
                 e.CellStyle.ForeColor = Color.FromKnownColor(KnownColor.Red)
+            Case REMOTE_SHARE_USER.Group
+                ' Mono shows a combo cell's value (the group ID) instead of its DisplayMember.
+                e.Value = GetGroupList().Where(Function(g) g.GroupID = CInt(e.Value)).Select(Function(g) g.GroupName).FirstOrDefault()
+                e.FormattingApplied = True
+            Case REMOTE_SHARE_USER.ErrorImage
+                ' Mono draws its missing-image cross for an empty image cell whatever NullValue says.
+                If e.Value Is Nothing Then e.Value = NO_IMAGE : e.FormattingApplied = True
         End Select
     End Sub
 
@@ -568,6 +575,8 @@ Public Class frmLinkServer
             Dim combo As ComboBox = DirectCast(e.Control, ComboBox)
             'SelectedValueChanged
             RemoveHandler combo.SelectedValueChanged, New EventHandler(AddressOf GroupSelectionChanged)
+            ' Mono selects the cell's formatted text, which is no item of the bound combo.
+            combo.SelectedValue = dgvClusterUsers.CurrentCell.Value
             AddHandler combo.SelectedValueChanged, New EventHandler(AddressOf GroupSelectionChanged)
             AddHandler combo.Leave, New EventHandler(AddressOf RemoveGroupSelectionChangedHandler)
         End If
@@ -585,6 +594,8 @@ Public Class frmLinkServer
             ' The selected cell is taken as the cell whose combo is open.
             Dim rowIndex As Integer = dgvClusterUsers.SelectedCells(0).RowIndex
             Dim colIndex As Integer = dgvClusterUsers.SelectedCells(0).ColumnIndex
+            ' Mono commits the combo's text, not its SelectedValue, so the group ID is stored here.
+            dgvClusterUsers.Rows(rowIndex).Cells(REMOTE_SHARE_USER.Group).Value = combo.SelectedValue
 
             Dim chkCell As DataGridViewCheckBoxCell = dgvClusterUsers.Rows(rowIndex).Cells(REMOTE_SHARE_USER.Accept)
             Dim msg As String = CStr(dgvClusterUsers.Rows(rowIndex).Cells(REMOTE_SHARE_USER.ErrorMessage).Value)
@@ -678,6 +689,7 @@ Public Class frmLinkServer
 #Region "GroupList"
 
     Dim NO_GROUP_MESSAGE As String = "Group required!"
+    Dim NO_IMAGE As New Bitmap(1, 1)
     Dim PREVIOUS_SORT_ORDER As SortOrder
     Dim PREVIOUS_COLUMN As DataGridViewColumn
 

@@ -98,7 +98,7 @@ Public Class frmUser
                 End If
             Else
                 isSetPhoto = True
-                Photo = String.Concat(Me.Tag, "U", Now.ToString("yyyyMMddHHmmss"), Path.GetExtension(picbUserPhoto.Tag))
+                Photo = String.Concat(CStr(Me.Tag), "U", Now.ToString("yyyyMMddHHmmss"), Path.GetExtension(picbUserPhoto.Tag))
 
                 System.IO.File.Copy(picbUserPhoto.Tag, Path.Combine(PHOTOPATH, Photo))
                 System.IO.File.Copy(picbUserPhoto.ImageLocation, Path.Combine(Path.Combine(PHOTOPATH, "mini"), Photo))
@@ -230,6 +230,8 @@ Public Class frmUser
     End Sub
     Private Sub picDeleteUPhoto_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles picDeleteUPhoto.Click
         picbUserPhoto.ImageLocation = ""
+        ' Mono keeps the shown image when ImageLocation is emptied, so it is cleared as well.
+        picbUserPhoto.Image = Nothing
         picbUserPhoto.Tag = ""
         lblPhotoCaption.Visible = True
         picDeleteUPhoto.Visible = False

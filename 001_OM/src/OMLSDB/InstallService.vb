@@ -1,7 +1,7 @@
 Namespace OMLSDB.DTO
 
     ''' <summary>
-    ''' Sets the database up for the admin program: the seeding initializer, and the library's database made to exist.
+    ''' Sets the database up for the admin program: the seeding initializer, which makes and seeds a database on its first use.
     ''' </summary>
     Public Class InstallService
         Implements IDatabaseInitializer
@@ -16,9 +16,6 @@ Namespace OMLSDB.DTO
         Private Sub SetDatabaseInitializer() Implements IDatabaseInitializer.SetDatabaseInitializer
             ' An LSDb on another database meets the same initializer when it first uses it.
             Database.SetInitializer(New AfterCreateDatabaseIfNotExists(Of OMLSEntities))
-            Using db As New OMLSEntities
-                db.Database.Initialize(False)
-            End Using
         End Sub
     End Class
 
