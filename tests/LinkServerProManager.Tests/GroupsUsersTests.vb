@@ -19,12 +19,27 @@ Public Class GroupsUsersTests
         Return GetType(Main).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(m, args)
     End Function
 
-    ''' <summary>Runs a Main handler; its dialog (or the open file dialog) goes to fill.</summary>
-    Private Function Dlg(handler As String, Optional fill As Action(Of Object) = Nothing) As List(Of String)
-        Return UI.Run(Sub() UI.Click(m, handler), Sub(f) fill(f))
+    ''' <summary>Runs a Main handler (or key); its dialogs go to fill, and one whose fill fails is closed.</summary>
+    Private Function Dlg(Of T As Form)(handler As Object, Optional fill As Action(Of T) = Nothing) As List(Of String)
+        Dim err As Exception = Nothing
+        Dlg = UI.Run(Sub() If TypeOf handler Is Keys Then Call_("OnKeyDown", New KeyEventArgs(handler)) Else UI.Click(m, handler), Sub(f)
+            Try
+                fill(CType(f, T))
+            Catch ex As Exception
+                err = ex
+                f.Close()
+            End Try
+        End Sub)
+        If err IsNot Nothing Then Throw err
     End Function
 
-    ''' <summary>Selects only the rows with these names (groups) or logins (users); returns the first.</summary>
+    ''' <summary>Presses OK; a dialog that OK left open is closed.</summary>
+    Private Shared Sub Ok(d As Form)
+        UI.Click(d, "btnOk_Click")
+        d.Close()
+    End Sub
+
+    ''' <summary>Selects only the rows of these groups or logins.</summary>
     Private Function Pick(ParamArray names As String()) As ListViewItem
         For Each i As ListViewItem In m.lstView.Items
             i.Selected = names.Contains(If(m.lstView.Tag = "USER", i.SubItems(1).Text, i.Text))
@@ -33,55 +48,54 @@ Public Class GroupsUsersTests
     End Function
 
     Private Function Row(text As String) As ListViewItem
-        Return m.lstView.Items.Cast(Of ListViewItem).SingleOrDefault(Function(i) i.Text = text)
+        Return m.lstView.FindItemWithText(text)
+    End Function
+
+    Private Shared Function NewUser(login As String, Optional group As Integer = 0) As Integer
+        Return gLS.AddUser(New User With {.LoginName = login, .DisplayName = login, .GroupId = group, .Role = "U", .Password = "x"})
     End Function
 
     <Fact>
     Public Sub GroupNewEditAndList()
         UI.Click(m, "btnGroups_Click")
         Dim seen As New List(Of Object)
-        Dlg("mnuGroupNew_Click", Sub(d)
+        Dlg(Of frmGroup)("mnuGroupNew_Click", Sub(d)
             d.btnOk.PerformClick()
             d.txtGroupName.Text = "gu,Team"
             d.optGrandGroup.Checked = True
             d.lstUsers.FindItemWithText("Others").Checked = True
             seen.AddRange({d.errP.GetError(d.txtGroupName), d.lstUsers.FindItemWithText("Others").Font.Bold})
-            d.btnOk.PerformClick()
+            Ok(d)
         End Sub)
-        Assert.Equal({"Required!", True}, seen)
-        Assert.Equal("Grant: Others", Row("gu Team").SubItems(1).Text)
+        Assert.Equal({"Required!", True, "Grant: Others"}, seen.Append(Row("gu Team").SubItems(1).Text))
         Pick("gu Team")
-        Dlg("mnuGroupEdit_Click", Sub(d)
+        Dlg(Of frmGroup)("mnuGroupEdit_Click", Sub(d)
             seen.Add(d.lstUsers.CheckedItems(0).Text)
             d.optDeniedGroup.Checked = True
-            d.btnOk.PerformClick()
+            Ok(d)
         End Sub)
-        Assert.Equal("Others", seen(2))
-        Assert.Equal("Deny: Others", Row("gu Team").SubItems(1).Text)
-        Assert.Equal("DG", gLS.GetGroup("gu Team").FilterType)
+        Assert.Equal({"Others", "Deny: Others", "DG"}, {seen(2), Row("gu Team").SubItems(1).Text, gLS.GetGroup("gu Team").FilterType})
         UI.Click(m, "btnGroups_Click")
         Assert.Equal({"Deny: Others", ""}, {Row("gu Team").SubItems(1).Text, Row("Others").SubItems(1).Text})
     End Sub
 
     <Fact>
     Public Sub GroupWithUsersIsNotDeleted()
-        Dim id = gLS.AddGroup(New Group With {.GroupName = "gu Busy"})
-        Dim uid = gLS.AddUser(New User With {.LoginName = "gu_busy", .DisplayName = "gu_busy", .GroupId = id, .Role = "U"})
+        Dim id = gLS.AddGroup(New Group With {.GroupName = "gu Busy"}), uid = NewUser("gu_busy", id)
         UI.Click(m, "btnGroups_Click")
         Pick("gu Busy")
-        Assert.Equal({"Are you sure to delete this item ?", "Group cannot be deleted, because some user(s) still belong to them."}, Dlg("mnuGroupDelete_Click"))
+        Assert.Equal({"Are you sure to delete this item ?", "Group cannot be deleted, because some user(s) still belong to them."}, Dlg(Of Form)("mnuGroupDelete_Click"))
         Assert.NotNull(Row("gu Busy"))
         gLS.DeleteUser({uid})
-        Dlg("mnuGroupDelete_Click")
-        Assert.Null(Row("gu Busy"))
-        Assert.Null(gLS.GetGroup(id))
+        Dlg(Of Form)("mnuGroupDelete_Click")
+        Assert.Equal({Nothing, Nothing}, {Row("gu Busy"), gLS.GetGroup(id)})
     End Sub
 
     <Fact>
     Public Sub UserNewEditAndAdministrator()
         UI.Click(m, "btnUsers_Click")
         Dim others = gLS.GetGroup("Others").GroupID, errors As Object = Nothing
-        Dim messages = Dlg("mnuUserNew_Click", Sub(d)
+        Dim messages = Dlg(Of frmUser)("mnuUserNew_Click", Sub(d)
             d.btnOk.PerformClick()
             errors = {d.txtDisplayName, d.cboGroup, d.txtLoginname, d.txtPassword, d.txtCPassword}.Select(Function(c) d.errP.GetError(c)).Distinct().ToArray()
             d.txtDisplayName.Text = "Gu Ann" : d.cboGroup.SelectedValue = others : d.txtLoginname.Text = "gu_ann" : d.txtMobilePhone.Text = "555-0170"
@@ -89,62 +103,55 @@ Public Class GroupsUsersTests
             d.BeginInvoke(Sub()
                               d.btnOk.PerformClick()
                               d.txtCPassword.Text = "p1"
-                              d.btnOk.PerformClick()
+                              Ok(d)
                           End Sub)
         End Sub)
         Assert.Equal({"Required!"}, errors)
         Assert.Equal({"Password & Confirm Password are not matching!"}, messages)
-        Dim r = Pick("gu_ann")
+        Dim r = Pick("gu_ann"), u = gLS.GetUser("gu_ann"), hash = gLS.Md5AddSecret("p1")
         Assert.Equal({"Gu Ann", "FEMALE_MANAGER", "Others", "555-0170"}, {r.Text, r.ImageKey, r.SubItems(2).Text, r.SubItems(3).Text})
-        Dim u = gLS.GetUser("gu_ann")
-        Assert.Equal({gLS.Md5AddSecret("p1"), "M", "F"}, {u.Password, u.Role, u.Gender})
-
-        Dlg("mnuUserEdit_Click", Sub(d)
+        Assert.Equal({hash, "M", "F"}, {u.Password, u.Role, u.Gender})
+        Dlg(Of frmUser)("mnuUserEdit_Click", Sub(d)
             d.txtDisplayName.Text = "Gu Anne"
-            d.btnOk.PerformClick()
+            Ok(d)
         End Sub)
-        Assert.Equal("Gu Anne", r.Text)
-        Assert.Equal(gLS.Md5AddSecret("p1"), gLS.GetUser("gu_ann").Password)
+        Assert.Equal({"Gu Anne", hash}, {r.Text, gLS.GetUser("gu_ann").Password})
         Pick("admin")
-        Dlg("mnuUserEdit_Click", Sub(d)
+        Dlg(Of frmUser)("mnuUserEdit_Click", Sub(d)
             d.cboGroup.SelectedValue = others
-            d.btnOk.PerformClick()
+            Ok(d)
         End Sub)
         Assert.Equal({"ADMIN", "A"}, {Pick("admin").ImageKey, gLS.GetUser("admin").Role})
     End Sub
 
     <Fact>
     Public Sub PhotoIsStoredAndRemoved()
-        Dim id = gLS.AddUser(New User With {.LoginName = "gu_pic", .DisplayName = "gu_pic", .Role = "U", .Password = "x"})
-        Dim src = IO.Path.Combine(IO.Path.GetTempPath(), "gu_pic.jpg")
+        Dim id = NewUser("gu_pic"), src = IO.Path.Combine(IO.Path.GetTempPath(), "gu_pic.jpg")
         Using b As New Drawing.Bitmap(200, 100) : b.Save(src, Drawing.Imaging.ImageFormat.Jpeg) : End Using
-        Dim profile = IO.Path.Combine(Global.LinkServerProManager.My.MyProject.Application.Info.DirectoryPath, "Profile")
-        Dim shown As Drawing.Size
+        Dim profile = IO.Path.Combine(Global.LinkServerProManager.My.MyProject.Application.Info.DirectoryPath, "Profile"), shown As Drawing.Size, cleared As Boolean
         UI.Click(m, "btnUsers_Click")
         Pick("gu_pic")
-        Dlg("mnuUserEdit_Click", Sub(d)
+        Dlg(Of Form)("mnuUserEdit_Click", Sub(d)
             If TypeOf d Is frmUser Then
                 d.BeginInvoke(Sub()
                                   UI.Click(d, "picbUserPhoto_Click")
-                                  shown = SizeOf(d.picbUserPhoto.ImageLocation)
-                                  d.btnOk.PerformClick()
-                                  d.Close()
+                                  shown = SizeOf(CType(d, frmUser).picbUserPhoto.ImageLocation)
+                                  Ok(d)
                               End Sub)
             Else ' the open file dialog
-                Dim all = Descendants(d)
-                all.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown AndAlso c.Text = "").Text = src
-                all.OfType(Of Button).First(Function(b) b.Text = "Open").PerformClick()
+                d.Controls.OfType(Of ComboBox).First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = src
+                d.Controls.OfType(Of Button).First(Function(b) b.Text = "Open").PerformClick()
             End If
         End Sub)
-        Assert.Equal(New Drawing.Size(50, 25), shown)
         Dim photo = gLS.GetUser(id).Photo, files = {IO.Path.Combine(profile, photo), IO.Path.Combine(profile, "mini", photo)}
         Assert.Matches("^" & id & "U\d{14}\.jpg$", photo)
-        Assert.Equal({New Drawing.Size(200, 100), shown}, files.Select(AddressOf SizeOf))
-        Dlg("mnuUserEdit_Click", Sub(d)
+        Assert.Equal({New Drawing.Size(50, 25), New Drawing.Size(200, 100), shown}, files.Select(AddressOf SizeOf).Prepend(shown))
+        Dlg(Of frmUser)("mnuUserEdit_Click", Sub(d)
             UI.Click(d, "picDeleteUPhoto_Click")
-            d.btnOk.PerformClick()
+            cleared = d.picbUserPhoto.Image Is Nothing
+            Ok(d)
         End Sub)
-        Assert.Equal("", gLS.GetUser(id).Photo)
+        Assert.Equal({"", "True"}, {gLS.GetUser(id).Photo, cleared.ToString()})
         Assert.DoesNotContain(files, AddressOf IO.File.Exists)
     End Sub
 
@@ -154,18 +161,12 @@ Public Class GroupsUsersTests
         End Using
     End Function
 
-    Private Shared Function Descendants(c As Control) As List(Of Control)
-        Dim list = c.Controls.Cast(Of Control).ToList()
-        Return list.Concat(list.SelectMany(AddressOf Descendants)).ToList()
-    End Function
-
     <Fact>
     Public Sub DeleteRemovesSelectedUsersButNotAdministrators()
-        gLS.AddUser(New User With {.LoginName = "gu_d1", .DisplayName = "gu_d1", .Role = "U"})
-        gLS.AddUser(New User With {.LoginName = "gu_d2", .DisplayName = "gu_d2", .Role = "M"})
+        NewUser("gu_d1") : NewUser("gu_d2")
         UI.Click(m, "btnUsers_Click")
         Pick("gu_d1", "gu_d2", "admin")
-        Assert.Equal({"Are you sure to delete this item(s) ?"}, Dlg("mnuUserDelete_Click"))
+        Assert.Equal({"Are you sure to delete this item(s) ?"}, Dlg(Of Form)("mnuUserDelete_Click"))
         Assert.Equal({"admin"}, m.lstView.SelectedItems.Cast(Of ListViewItem).Select(Function(i) i.SubItems(1).Text))
         Assert.Equal({False, False, True}, {"gu_d1", "gu_d2", "admin"}.Select(AddressOf gLS.CheckUserNameExists))
     End Sub
@@ -174,17 +175,16 @@ Public Class GroupsUsersTests
     Public Sub KeysActOnTheListShown()
         UI.Click(m, "btnGroups_Click")
         Dim edited As New List(Of Object)
-        Dim key = Sub(k As Keys) UI.Run(Sub() Call_("OnKeyDown", New KeyEventArgs(k)), Sub(f)
-            f.txtGroupName.Text = "gu Keys"
-            edited.Add(f.Tag)
-            f.btnOk.PerformClick()
-        End Sub)
-        key(Keys.Control Or Keys.N)
-        Pick("gu Keys")
-        key(Keys.Control Or Keys.E)
-        key(Keys.Enter)
+        For Each k In {Keys.Control Or Keys.N, Keys.Control Or Keys.E, Keys.Enter}
+            Dlg(Of frmGroup)(k, Sub(d)
+                d.txtGroupName.Text = "gu Keys"
+                edited.Add(d.Tag)
+                Ok(d)
+            End Sub)
+            Pick("gu Keys")
+        Next
         Assert.Equal({0, Row("gu Keys").Tag, Row("gu Keys").Tag}, edited)
-        key(Keys.Delete)
+        Dlg(Of Form)(Keys.Delete)
         Assert.Null(Row("gu Keys"))
     End Sub
 
