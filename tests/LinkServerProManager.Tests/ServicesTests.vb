@@ -11,10 +11,16 @@ Public Class ServicesTests
 
     Private ReadOnly form As New Main
     Private ReadOnly folder As String = AdminFixture.ProgramFolder
-    Private ReadOnly before As String() = Directory.GetFileSystemEntries(folder)
+    Private Shared ReadOnly serviceFiles As String() = {"LinkServerService.exe", "OM.dll", "EntityFramework.dll", "MySql.Data.dll", "MySql.Data.Entity.EF6.dll"}
+    Private ReadOnly before As String()
     Private ReadOnly scState As String = Path.Combine(Path.GetTempPath(), "sc-" & Guid.NewGuid().ToString("N"))
 
     Public Sub New()
+        ' What an interrupted run left in the shared testhost folder goes first.
+        For Each f In serviceFiles
+            File.Delete(Path.Combine(folder, f))
+        Next
+        before = Directory.GetFileSystemEntries(folder)
         Environment.SetEnvironmentVariable("SC_STATE", scState)
         ' A trial in force (the code's own stamps), so Run passes the licence check as written.
         Dim stamp = Call_("Encode", Now)
@@ -46,7 +52,7 @@ Public Class ServicesTests
     Private Function RunService() As List(Of String)
         Assert.False(Answers(), "Another link server already listens on port 8012.")
         Dim bin = Path.GetDirectoryName(New Uri(GetType(ServicesTests).Assembly.CodeBase).LocalPath)
-        For Each f In {"LinkServerService.exe", "OM.dll", "EntityFramework.dll", "MySql.Data.dll", "MySql.Data.Entity.EF6.dll"}
+        For Each f In serviceFiles
             If Not File.Exists(Path.Combine(folder, f)) Then File.Copy(Path.Combine(bin, f), Path.Combine(folder, f))
         Next
         Dim cfg = Path.Combine(folder, "ls.cfg")
