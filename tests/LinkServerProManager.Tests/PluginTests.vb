@@ -106,7 +106,7 @@ Public Class PluginTests
         Assert.Equal({"10.txt", "9.txt", "plugin.xml"}, IO.Directory.GetFiles(P(plugins, "Delta")).Select(Function(f) IO.Path.GetFileName(f)).OrderBy(Function(f) f, StringComparer.Ordinal))
     End Sub
 
-    <Fact(Skip:="Flaky here: the ASP.NET stand-in host did not run Install.aspx within the request time in the last full run")>
+    <Fact>
     Public Sub InstallAspxOfAReinstallRunsOnceAndIsDeleted()
         Dim ran = P(root, "ran.txt")
         Xml(P(plugins, "Echo"), "Echo", "1.0")
