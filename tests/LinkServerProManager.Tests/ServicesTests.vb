@@ -71,16 +71,21 @@ Public Class ServicesTests
     End Function
 
     ''' <summary>
-    ''' The library's calls to the service are tested in OM.Tests: made from this (Windows Forms) test process under
-    ''' Mono, a WCF call now and then stalls until its three-minute timeout although the service has answered.
+    ''' The library's caller is the example, in its own process: a WCF call made from this Windows Forms test process
+    ''' under Mono now and then stalls until its timeout although the service has answered (README).
     ''' </summary>
     <Fact>
-    Public Sub RunStartsTheServiceOnItsPort()
+    Public Sub RunStartsTheServiceThatTheLibraryReaches()
         Assert.Empty(RunService())
-        Assert.True(Answers())
         Assert.Equal("Running", form.lstView.Items(0).SubItems(1).Text)
         Assert.False(form.mnuServiceStart.Enabled)
         Assert.True(form.tsbStop.Enabled)
+        Dim bin = Path.GetDirectoryName(New Uri(GetType(ServicesTests).Assembly.CodeBase).LocalPath)
+        Dim example = Path.GetFullPath(Path.Combine(bin, "..", "..", "..", "..", "..", "examples", "OMExample", "bin", "Debug", "net48", "OMExample.exe"))
+        Directory.CreateDirectory(scState)
+        Using caller = Process.Start(New ProcessStartInfo("mono", """" & example & """") With {.WorkingDirectory = scState, .UseShellExecute = False, .RedirectStandardOutput = True})
+            Assert.Matches("Login ann\d+: Success", caller.StandardOutput.ReadToEnd())
+        End Using
     End Sub
 
     <Fact>
