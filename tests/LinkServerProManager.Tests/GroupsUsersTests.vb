@@ -116,6 +116,12 @@ Public Class GroupsUsersTests
             Ok(d)
         End Sub)
         Assert.Equal({"Gu Anne", hash}, {r.Text, gLS.GetUser("gu_ann").Password})
+        Pick("gu_ann")
+        Assert.Equal({"Username already exists. Please enter a different user name."}, Dlg(Of frmUser)("mnuUserEdit_Click", Sub(d)
+            d.txtLoginname.Text = "admin"
+            d.BeginInvoke(Sub() Ok(d))
+        End Sub))
+        Assert.Equal({"gu_ann", "Gu Anne"}, {Pick("gu_ann").SubItems(1).Text, gLS.GetUser("gu_ann").DisplayName})
         Pick("admin")
         Dlg(Of frmUser)("mnuUserEdit_Click", Sub(d)
             d.cboGroup.SelectedValue = others

@@ -171,10 +171,11 @@ Namespace OMLSDB
 
         ''' <summary>
         ''' Saves what frmUser edits; an import also sets active, the Active Directory flag and the business
-        ''' phone, and leaves an administrator's role as it is.
+        ''' phone, and leaves an administrator's role as it is. A login name that another user has is refused.
         ''' </summary>
         Public Sub UpdateUser(user As DTO.User, fromImport As Boolean)
             Using c = Db()
+                If c.om_user_master.Any(Function(u) u.login_name = user.LoginName AndAlso u.user_id <> user.UserID) Then Throw New LSProException(LSProException.CreateUserStatus.DuplicateUserName)
                 Dim row = c.om_user_master.Single(Function(u) u.user_id = user.UserID)
                 Dim role As String = row.role
                 CopyUser(user, row, fromImport)
