@@ -23,9 +23,10 @@ Public Class frmHideOfflineUsers
         Me.Cursor = Cursors.WaitCursor
 
         HideOfflineUsersList.DataSource = Nothing
-        ' Only the designer columns are kept, filled through their DataPropertyName.
+        ' Only the designer columns are kept, filled through their DataPropertyName. The grid edits
+        ' copies, so Cancel leaves the given list as it was.
         HideOfflineUsersList.AutoGenerateColumns = False
-        HideOfflineUsersList.DataSource = _HideOfflineUsers
+        HideOfflineUsersList.DataSource = _HideOfflineUsers.Select(Function(h) New HideOfflineUsers With {.ID = h.ID, .Name = h.Name, .HideOffline = h.HideOffline, .IsFemale = h.IsFemale, .IsGroup = h.IsGroup}).ToList()
         ' Mono raises no RowsAdded for bound rows, so the icons are drawn here once.
         HideOfflineUsersList_RowsAdded(Nothing, Nothing)
         _WindowLoaded = True
@@ -47,6 +48,7 @@ Public Class frmHideOfflineUsers
         Next
         _HideOfflineUsers = HideOff
         Me.Cursor = Cursors.Default
+        Me.DialogResult = System.Windows.Forms.DialogResult.OK
         Me.Close()
     End Sub
 

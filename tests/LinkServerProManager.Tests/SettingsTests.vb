@@ -199,4 +199,19 @@ Public Class SettingsTests
         UI.Click(c, "OK_Button_Click")
         Assert.Equal(0, gLS.GetHideOfflineCount())
     End Sub
+
+    <Fact>
+    Public Sub CancelInOptionsLeavesWhatClientSettingsSaves()
+        gLS.RemoveAllHideOffline()
+        Dim c As New frmClientSettings
+        c.LoadData()
+        c.chkHideOfflineUsers.Checked = True
+        UI.Run(Sub() UI.Click(c, "btnHideOffilneUsers_Click"), Sub(f)
+            DirectCast(f, frmHideOfflineUsers).HideOfflineUsersList.Rows(0).Cells(0).Value = False
+            DirectCast(f, frmHideOfflineUsers).Cancel_Button.PerformClick()
+        End Sub)
+        UI.Click(c, "OK_Button_Click")
+        Assert.Equal(gLS.GetGroupList().Count + gLS.GetUserList().Count, gLS.GetHideOfflineCount())
+        gLS.RemoveAllHideOffline()
+    End Sub
 End Class
