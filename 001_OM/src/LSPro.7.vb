@@ -270,7 +270,7 @@ Partial Public Class LSPro
         If ImageData Is Nothing Then Return
 
         Try
-            Using fs As New FileStream(FilePath, FileMode.OpenOrCreate, FileAccess.Write)
+            Using fs As New FileStream(FilePath, FileMode.Create, FileAccess.Write)
                 Using bw As New BinaryWriter(fs)
                     bw.Write(ImageData)
                     bw.Flush() ' push from buffer to backing store
