@@ -28,8 +28,8 @@ Friend Class LSProService
         _lsProAction.ProcessMessage(m.key, m.flag, m.destination, m.data)
     End Sub
 
-    Public Function ValidatePluginToken(ByVal pluginToken As String, ByRef userID As Long, ByRef accessToken As String) As Boolean
-        Return _lsProAction.ValidatePluginToken(pluginToken, userID, accessToken)
+    Public Function ValidatePluginToken(ByVal pluginToken As String, ByRef userKey As String, ByRef accessToken As String) As Boolean
+        Return _lsProAction.ValidatePluginToken(pluginToken, userKey, accessToken)
     End Function
 
     Public Function GetCompanyname() As String

@@ -48,7 +48,7 @@ Class MobiFunc
             Return Convert.ToBase64String(ms.ToArray())
 
         Catch e As Exception
-            Return e.Message
+            Return String.Empty
 
         End Try
 

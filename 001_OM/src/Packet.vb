@@ -56,7 +56,7 @@ Public Class Packet
             Try
                 Return _decryptor.TransformFinalBlock(data, 0, data.Length)
             Catch ex As Exception
-                Return New Byte(0) {}
+                Return Nothing
             End Try
         End SyncLock
     End Function

@@ -26,6 +26,8 @@ Public Class PacketRulesTests
         Dim token = MobiFunc.Encrypt("OM^7^15^101010^1", "TOKEN_SECRET_PLACEHOLDER")
         Assert.Equal("OM^7^15^101010^1", MobiFunc.Decrypt(token, "TOKEN_SECRET_PLACEHOLDER"))
         Assert.NotEqual("OM^7^15^101010^1", MobiFunc.Decrypt(token, "OTHERKEY"))
+        Assert.Equal("", MobiFunc.Encrypt("OM^7^15^101010^1", "SHORT"))
+        Assert.Null(New Packet("PACKET_PASSWORD", "IV_PLACEHOLDER16").UnPack({1, 2, 3}))
         Dim setting = EncryptStr("DB_PASSWORD", "CONFIG_KEY_PLACEHOLDER")
         Assert.Equal("DB_PASSWORD", DecryptStr(setting, "CONFIG_KEY_PLACEHOLDER"))
         Assert.NotEqual("DB_PASSWORD", DecryptStr(setting, "OTHER"))
