@@ -58,7 +58,7 @@ Friend Class ConfigOpt
             Return DefaultValue
          End If
       Catch ex As Exception
-         Return String.Empty
+         Return DefaultValue
       End Try
 
    End Function

@@ -131,14 +131,14 @@ exitexit:
         Dim s As New MemoryStream()
         serializer.WriteObject(s, obj)
 
-        ' The serializer writes UTF-8 bytes, and this line decodes them with the system default
-        ' code page, not UTF-8.
-        Return Encoding.[Default].GetString(s.ToArray())
+        ' The serializer writes UTF-8 bytes, so they are decoded as UTF-8.
+        Return Encoding.UTF8.GetString(s.ToArray())
     End Function
 
     Private Shared mutexFile As Mutex
     Public Shared Sub WriteLog(ByVal log As String)
-        ' Failures inside the Try are caught and dropped. The Finally block releases the mutex.
+        ' Failures inside the Try are caught and dropped. The Finally block releases the mutex once it is held.
+        Dim owned As Boolean = False
         Try
             If Not Directory.Exists(modCommon.CURDIRPATH) Then
                 Directory.CreateDirectory(modCommon.CURDIRPATH)
@@ -148,7 +148,7 @@ exitexit:
             ' The mutex is named, so writers in other processes that open "LogMutex" also wait
             ' here before appending to the same file.
             mutexFile = LogMutex.mutexFile
-            mutexFile.WaitOne()
+            owned = mutexFile.WaitOne()
             Using fs As New FileStream(strLogFile, FileMode.Append, FileAccess.Write)
                 Using s As New StreamWriter(fs)
                     s.BaseStream.Seek(0, SeekOrigin.End)
@@ -159,7 +159,7 @@ exitexit:
             End Using
         Catch ex As Exception
         Finally
-            mutexFile.ReleaseMutex()
+            If owned Then mutexFile.ReleaseMutex()
         End Try
     End Sub
 

@@ -169,7 +169,7 @@ Partial Public Class LSPro
                     End If
 
                     Dim createdUser = CreateUser(adUser, True)
-                    If createdUser IsNot Nothing Then Return True
+                    Return createdUser IsNot Nothing
                 Else
                     'Login
                     adUser = GetUser(userName)

@@ -144,6 +144,7 @@ Partial Public Class LSPro
                     End Try
 
                 Next
+                users = users.Where(Function(u) u IsNot Nothing).ToArray()
 
             Else
                 Dim requestUser = GetUser(requester)

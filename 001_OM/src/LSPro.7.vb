@@ -58,6 +58,7 @@ Partial Public Class LSPro
                             WriteLog("GetOnlineUsers For: " & ex.Message & " :: " & Lines(mainIndex))
                         End Try
                     Next
+                    users = users.Where(Function(u) u IsNot Nothing).ToArray()
                 End If
             Else
                 ' get online users from db
@@ -278,6 +279,7 @@ Partial Public Class LSPro
                 End Using
             End Using
         Catch ex As Exception
+            Throw
         End Try
     End Sub
 
@@ -312,6 +314,7 @@ Partial Public Class LSPro
             newImage = Original.GetThumbnailImage(newCx, newCy, Nothing, IntPtr.Zero).Clone()
             newImage.Save(destPath, System.Drawing.Imaging.ImageFormat.Jpeg)
         Catch exp As Exception
+            Throw
         Finally
             If newImage IsNot Nothing Then
                 newImage.Dispose()

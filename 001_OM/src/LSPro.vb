@@ -30,7 +30,7 @@ Partial Public Class LSPro
                 'encrypt password
                 user.Password = Md5AddSecret(user.Password)
 
-                If user.GroupId <= 0 Then user.GroupId = (From g In db.om_group_master Where g.name = "Others" Select g.group_id).FirstOrDefault()
+                If user.GroupId <= 0 Then user.GroupId = groupId
 
                 Dim gender As String = String.Empty
                 Select Case user.Gender

@@ -29,7 +29,7 @@ Friend Class MemoryCacheManager
 
         Dim policy As New CacheItemPolicy()
         policy.AbsoluteExpiration = DateTime.Now + TimeSpan.FromMinutes(cacheTime)
-        Cache.Add(New CacheItem(key, data), policy)
+        Cache.Set(New CacheItem(key, data), policy)
     End Sub
 
     ''' <summary>

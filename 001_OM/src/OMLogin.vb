@@ -115,6 +115,7 @@ Public Class Group
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
+    <DataMember()> _
     Public Property GroupKey As String
 
     ''' <summary>
@@ -123,6 +124,7 @@ Public Class Group
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
+    <DataMember()> _
     Public Property GroupName As String
 
     ''' <summary>
@@ -131,6 +133,7 @@ Public Class Group
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
+    <DataMember()> _
     Public Property FilterGroupType As FilterGroupType
 
     ''' <summary>
@@ -139,6 +142,7 @@ Public Class Group
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
+    <DataMember()> _
     Public Property RestrictionGroupKeys As String()
 
 #End Region

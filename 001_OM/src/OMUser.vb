@@ -58,6 +58,7 @@ Public Class User
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
+    <DataMember()> _
     Public Property UserKey As String
 
     ''' <summary>
@@ -66,6 +67,7 @@ Public Class User
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
+    <DataMember()> _
     Public Property DisplayName As String
 
     ''' <summary>
@@ -74,6 +76,7 @@ Public Class User
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
+    <DataMember()> _
     Public Property UserName As String
 
     ''' <summary>
@@ -91,6 +94,7 @@ Public Class User
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
+    <DataMember()> _
     Public Property GroupName As String
 
     ''' <summary>
@@ -99,6 +103,7 @@ Public Class User
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
+    <DataMember()> _
     Public Property Gender As Gender
 
     ''' <summary>
@@ -107,14 +112,19 @@ Public Class User
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
+    <DataMember()> _
     Public Property IsManager As Boolean
 
+    <DataMember()> _
     Public Property Email As String
 
+    <DataMember()> _
     Public Property UserStatus As String
 
+    <DataMember()> _
     Public Property PersonalStatus As String
 
+    <DataMember()> _
     Public Property Phone As String
 
     ''' <summary>
@@ -123,9 +133,11 @@ Public Class User
     ''' <value></value>
     ''' <returns></returns>
     ''' <remarks></remarks>
+    <DataMember()> _
     Public Property CreatedDate As Date
 
     Private _clusterLinkserverID As Integer ''''Vrs Enhancement
+    <DataMember()> _
     Public Property ClusterLinkserverID() As Integer ''' For Clustering
         Get
             Return _clusterLinkserverID

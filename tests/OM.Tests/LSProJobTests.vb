@@ -114,6 +114,13 @@ Public Class LSProJobTests
     End Sub
 
     <Fact>
+    Public Sub UsersAndGroupsSerializeTheirMembers()
+        Dim u = LSPro.GetAllUsers(admin).First(Function(x) x.UserName = "admin")
+        Assert.Contains("""DisplayName"":""Administrator""", Func.JSonSerializationObject(u))
+        Assert.Contains("""GroupName"":""Others""", Func.JSonSerializationObject(New Group With {.GroupName = "Others"}))
+    End Sub
+
+    <Fact>
     Public Sub RolesAndCompanyName()
         Dim mgrKey = f.NewUser("ro1", manager:=True).UserKey
         Dim mgr = LSPro.ValidateUser("ro1", "pw").AccessToken
