@@ -103,6 +103,18 @@ Public Class SocketsTests
         Assert.Equal(New Byte() {3}, Take()(1))
     End Sub
 
+    <Fact> Public Sub AnonymousDataIsHandedOverInOrder()
+        L.EndListen()
+        L.StartListen(New IPEndPoint(IPAddress.Loopback, Port), Sub(c, b)
+                                                                  If b(0) = 1 Then Thread.Sleep(300)
+                                                                  Anon.Add({c, b})
+                                                              End Sub)
+        Dim s As Socket = Client()
+        s.Send({1}) : Thread.Sleep(100) : s.Send({2})
+        Assert.Equal(New Byte() {1}, Take()(1))
+        Assert.Equal(New Byte() {2}, Take()(1))
+    End Sub
+
     <Fact> Public Sub SocketSendsQueuedMessagesInOrder()
         Dim c As Socket = Nothing, u As TUser = Login("K", c), all As New IO.MemoryStream
         For i As Integer = 1 To 300
@@ -117,10 +129,13 @@ Public Class SocketsTests
         Dim c As Socket = Nothing, u As TUser = Login("K", c)
         Dim got As New BlockingCollection(Of Object)
         AddHandler u.Received, Sub(s, b) got.Add(Text.Encoding.UTF8.GetString(b))
+        AddHandler u.Received, Sub(s, b) Throw New InvalidOperationException ' a failing handler stops no receiving
         AddHandler u.Disconnected, Sub(s, e) got.Add(s)
         c.Send(Text.Encoding.UTF8.GetBytes("abc"))
         Dim x As Object = Nothing
         Assert.True(got.TryTake(x, 5000)) : Assert.Equal("abc", x)
+        c.Send(Text.Encoding.UTF8.GetBytes("de"))
+        Assert.True(got.TryTake(x, 5000)) : Assert.Equal("de", x)
         c.Close()
         Assert.True(got.TryTake(x, 5000)) : Assert.Same(u, x)
         Assert.False(got.TryTake(x, 300)) ' once only

@@ -53,7 +53,10 @@ Public Class WinSocket
 
         Catch e As Exception
             AppendFile("*** Error on ReceiveBegin: " & e.Message)
+            ' A connection closed here (not already closed by its owner) is reported as Disconnected.
+            Dim wasOpen As Boolean = Not _connection Is Nothing
             CloseConnection()
+            If (wasOpen) Then RaiseEvent_Disconnected(Nothing)
         End Try
     End Sub
 
@@ -86,7 +89,10 @@ Public Class WinSocket
             End If
 
         Catch ex As Exception
-
+            ' A Received handler failed: the data was read, so receiving goes on. ReceiveBegin is the
+            ' last step of the Try, so it has not run yet.
+            AppendFile("*** Error on ReceiveCallBack: " & ex.Message)
+            If (intCount > 0) Then Call ReceiveBegin()
         End Try
 
         ' A count of 0 means the peer closed the connection. The count is also still 0 if
@@ -103,9 +109,9 @@ Public Class WinSocket
         If (Authenticated) Then
             Call RaiseEvent_Received(m.Buffer)
         Else
-            ' Anonymous data is processed on a pool thread so it does not hold up receiving.
-            ' Authenticated data is raised on this thread.
-            System.Threading.ThreadPool.QueueUserWorkItem(AddressOf ProcessAnonymous, m.Buffer)
+            ' Anonymous data is processed on this thread too, before the next receive starts, so the
+            ' pieces of a login come in order, one at a time.
+            Call ProcessAnonymous(m.Buffer)
         End If
 
     End Sub
@@ -176,10 +182,13 @@ Public Class WinSocket
             If _connection.Connected Then
 
                 ' The count is read before the add, so only a caller that finds the queue empty
-                ' starts sending. Otherwise SendCallBackProcessing drains the queue.
-                act = WriteQueueCount()
+                ' starts sending. Otherwise SendCallBackProcessing drains the queue. Both are done
+                ' under the queue's lock, so no other Send or WriteQueuePull comes between them.
+                SyncLock Me
+                    act = WriteQueueCount()
 
-                WriteQueueAdd(m, 1024)
+                    WriteQueueAdd(m, 1024)
+                End SyncLock
 
                 If (act = 0) Then
                     SendFromQueue()
