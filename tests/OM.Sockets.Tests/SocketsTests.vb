@@ -157,7 +157,7 @@ Public Class SocketsTests
         Dim sc As Socket = Nothing, rc As Socket = Nothing, s As TUser = Login("S", sc)
         Dim fr As FileRouter = Router(s, 1)
         fr.AddFromUser(s)
-        fr.AddToUser(Login("R", rc))
+        Assert.True(fr.AddToUser(Login("R", rc)))
         Expect(FileRouter.Transfer_Event.SEND_START)
         Dim p1() As Byte = Pkt(1, 1024), p23() As Byte = Pkt(2, 1024).Concat(Pkt(3, 100)).ToArray
         sc.Send(p1, 3, SocketFlags.None) : Thread.Sleep(200)
@@ -172,11 +172,12 @@ Public Class SocketsTests
         Assert.Equal({p1, Pkt(2, 1024), Pkt(3, 100)}.Select(Function(b) Convert.ToBase64String(b)).OrderBy(Function(t) t), got.OrderBy(Function(t) t))
     End Sub
 
-    <Fact> Public Sub RouterStartsAfterWaitIntervalAndRelaysToAll()
+    <Theory, InlineData(False), InlineData(True)> Public Sub RouterStartsAfterWaitIntervalAndRelaysToAll(countAfterSender As Boolean)
         Dim sc As Socket = Nothing, r1 As Socket = Nothing, r2 As Socket = Nothing, s As TUser = Login("S", sc)
-        Dim fr As FileRouter = Router(s, 3)
+        Dim fr As FileRouter = Router(s, If(countAfterSender, 0, 3))
         fr.WaitInerval = 300
         fr.AddFromUser(s)
+        If countAfterSender Then fr.RecipientCount = 3
         fr.AddToUser(Login("R1", r1))
         fr.AddToUser(Login("R2", r2))
         Assert.Equal(0, Events.Count)
@@ -210,6 +211,15 @@ Public Class SocketsTests
         Thread.Sleep(200) ' the router closes the file just after CloseTransfer
         Assert.Equal(data, IO.File.ReadAllBytes(f))
         IO.File.Delete(f)
+    End Sub
+
+    <Fact> Public Sub RouterClosesOfflineTransferWhenWriteFails()
+        Dim sc As Socket = Nothing, s As TUser = Login("S", sc), fr As FileRouter = Router(s, 1)
+        fr.FileName = IO.Path.Combine(IO.Path.GetTempPath, Guid.NewGuid.ToString, "f") : fr.FileLength = 20
+        fr.AddFromUser(s)
+        sc.Send(Pkt(1, 10))
+        Expect(FileRouter.Transfer_Event.CLOSED)
+        Assert.True(PeerClosed(sc))
     End Sub
 
     <Fact> Public Sub RouterClosesBothSidesWhenSenderDisconnects()

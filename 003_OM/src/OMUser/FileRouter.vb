@@ -99,6 +99,16 @@ Namespace OMUser
                 If _recipientCount > 1 And Not _fromUser Is Nothing Then
                     RemoveHandler _fromUser.Received, AddressOf SenderOnReceived
                     RemoveHandler _fromUser.Received, AddressOf ValidPacketSenderOnReceived
+                    If _fileName = "" Then
+                        'multiple, as FromUser attaches it (once)
+                        RemoveHandler _fromUser.Received, AddressOf ValidPacketSenderOnReceivedtoALL
+                        RemoveHandler _fromUser.Received, AddressOf SenderOnReceivedtoALL
+                        If IsValidFilePacket Then
+                            AddHandler _fromUser.Received, AddressOf ValidPacketSenderOnReceivedtoALL
+                        Else
+                            AddHandler _fromUser.Received, AddressOf SenderOnReceivedtoALL
+                        End If
+                    End If
                 End If
             End Set
         End Property
@@ -160,7 +170,7 @@ Namespace OMUser
                     _toSingleUser = tUser
                 End If
                 InvokeCheck()
-                Return Nothing
+                Return True
             End If
         End Function
         Private Sub InvokeCheck()
@@ -302,6 +312,8 @@ Namespace OMUser
                     End If
                 End Using
             Catch ex As Exception
+                Func.AppendFile("SenderOnReceivedtoOffline: " & ex.Message)
+                CloseTransfer()
             Finally
 
             End Try
