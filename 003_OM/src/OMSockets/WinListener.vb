@@ -74,6 +74,7 @@ Public Class WinListener
         Dim ex As String = String.Empty
 
         Dim sock As WinSocket = Nothing
+        Dim accepting As Boolean = False
 
         Try
 
@@ -82,6 +83,7 @@ Public Class WinListener
             ' Accepting again before validation means a blocked or slow client does not delay the
             ' next connection.
             _socket.BeginAccept(AddressOf WinSocketClientConnect, _socket)
+            accepting = True
 
             If (Not _validate Is Nothing) Then
 
@@ -154,10 +156,12 @@ Public Class WinListener
                     AppendFile("Connection is closed")
                 End If
 
-                ' Accepting restarts after a failure, so one bad connection does not stop the
-                ' listener.
-                _socket.BeginAccept(AddressOf WinSocketClientConnect, _socket)
-                AppendFile("Socket Re-BeginAccept")
+                ' Accepting restarts after a failure that came before it was restarted above, so one
+                ' bad connection does not stop the listener and no second accept is started.
+                If (Not accepting) Then
+                    _socket.BeginAccept(AddressOf WinSocketClientConnect, _socket)
+                    AppendFile("Socket Re-BeginAccept")
+                End If
 
             Catch e2 As Exception
                 AppendFile("*** Error on WinSocketClientConnect2: " & e2.Message)

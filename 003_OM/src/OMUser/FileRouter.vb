@@ -187,8 +187,10 @@ Namespace OMUser
         Dim requestSent As Boolean
         Private received As Byte()
         Private Sub InvokeRequestSender()
-            If requestSent Then Return
-            requestSent = True
+            SyncLock Me
+                If requestSent Then Return
+                requestSent = True
+            End SyncLock
             If _timer IsNot Nothing Then
                 _timer.Stop()
                 _timer.Enabled = False
@@ -415,12 +417,16 @@ Namespace OMUser
         Public Overridable Sub CloseTransfer(Optional ByVal requestSender As Boolean = True)
             If _fromUser Is Nothing And _toUsers Is Nothing Then Return
             Try
+                If _timer IsNot Nothing Then _timer.Dispose()
                 If requestSender Then
                     _requestSender(_sender, Nothing, _lsUserFrom, _fileKey, Transfer_Event.CLOSED)
                 End If
                 If Not _fromUser Is Nothing Then
                     RemoveHandler _fromUser.Received, AddressOf SenderOnReceived
                     RemoveHandler _fromUser.Received, AddressOf ValidPacketSenderOnReceived
+                    RemoveHandler _fromUser.Received, AddressOf SenderOnReceivedtoALL
+                    RemoveHandler _fromUser.Received, AddressOf ValidPacketSenderOnReceivedtoALL
+                    RemoveHandler _fromUser.Received, AddressOf SenderOnReceivedtoOffline
                     RemoveHandler _fromUser.Disconnected, AddressOf SenderOnDisconnected
                     _fromUser.CloseConnection()
                     _fromUser = Nothing
@@ -428,6 +434,7 @@ Namespace OMUser
                 If Not _toUsers Is Nothing Then
                     For Each tUserKey As User In _toUsers.Values
                         RemoveHandler tUserKey.Received, AddressOf ReceiverOnReceived
+                        RemoveHandler tUserKey.Disconnected, AddressOf ReceiverOnDisconnected
                         tUserKey.CloseConnection()
                         tUserKey = Nothing
                     Next

@@ -116,7 +116,7 @@ Namespace OMUser
             End Try
         End Sub
         Public Function GetFileRouter(ByVal fileKey As String) As FileRouter
-            If mFiles.ContainsKey(fileKey) Then Return mFiles(fileKey)
+            If Not mFiles Is Nothing AndAlso mFiles.ContainsKey(fileKey) Then Return mFiles(fileKey)
             Return Nothing
         End Function
         Public Sub ClearFileSendQueue()
@@ -139,6 +139,8 @@ Namespace OMUser
         Public Overridable Sub CloseConnection()
             Try
                 _userConnection.CloseConnection()
+                RemoveHandler _userConnection.Received, AddressOf OnReceived
+                RemoveHandler _userConnection.Disconnected, AddressOf onDisconnected
                 _userConnection = Nothing
                 Me.Dispose()
             Catch ex As Exception
