@@ -408,7 +408,7 @@ Partial Public Class Main
 
             End If
         Catch ex As Exception
-
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "Linkserver Promanager")
         End Try
 
     End Function
@@ -441,6 +441,8 @@ Partial Public Class Main
         If Not Directory.Exists(instlPath) Then
             Directory.CreateDirectory(instlPath)
             My.Computer.FileSystem.CopyDirectory(installSourcePath, instlPath, True)
+            Call Me.ExecuteInstallAspx(pluginName, instlPath)
+            If Not PluginUpdateServer Is Nothing Then PluginUpdateServer.ShutDown() : PluginUpdateServer = Nothing
             Return True
         End If
         Dim newVersion, destinationversion As Decimal
@@ -555,7 +557,7 @@ Partial Public Class Main
                 request = CType(WebRequest.Create(url), HttpWebRequest)
                 response = CType(request.GetResponse(), HttpWebResponse)
             Catch ex As Exception
-
+                MsgBox(ex.Message, MsgBoxStyle.Critical, "Linkserver Promanager")
             End Try
 
             If Not response Is Nothing Then
@@ -660,7 +662,7 @@ Partial Public Class Main
         Me.cboCLUser.DisplayMember = "DisplayName"
         Me.cboCLUser.ValueMember = "LoginName"
         Me.cboCLUser.DataSource = users
-        Me.cboCLUser.SelectedIndex = 0
+        If users.Length > 0 Then Me.cboCLUser.SelectedIndex = 0
     End Sub
 
 End Class

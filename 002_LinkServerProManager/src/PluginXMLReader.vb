@@ -7,6 +7,7 @@ Public Class PluginXMLReader
     Public [Date] As String = String.Empty
     Public URL As String = String.Empty
     Sub ReadXMLAttributesfromXMLFile(ByVal xmlFileLocation As String)
+        Dim reader As XmlTextReader = Nothing
         Try
             ' Reset first, so elements missing from this file stay empty rather than keeping
             ' values from an earlier read.
@@ -16,35 +17,37 @@ Public Class PluginXMLReader
             Version = String.Empty
             [Date] = String.Empty
             URL = String.Empty
-            Dim reader As New XmlTextReader(xmlFileLocation)
+            reader = New XmlTextReader(xmlFileLocation)
             reader.WhitespaceHandling = WhitespaceHandling.None
             ' Elements are matched by name at any depth, and a repeated element overwrites the
-            ' earlier value. ReadElementString moves the reader past the element, so the later
-            ' checks see the next node. An error keeps whatever was read before it.
+            ' earlier value. ReadString stops on the element's end tag, so the next Read reaches the
+            ' following element whatever the order. An error keeps whatever was read before it.
             While reader.Read()
                 If reader.Name.ToString() = "name" Then
-                    Name = Trim(reader.ReadElementString("name").ToString)
+                    Name = Trim(reader.ReadString().ToString)
                 End If
                 If reader.Name.ToString() = "description" Then
-                    Description = Trim(reader.ReadElementString("description").ToString)
+                    Description = Trim(reader.ReadString().ToString)
                 End If
                 If reader.Name.ToString() = "author" Then
-                    Author = Trim(reader.ReadElementString("author").ToString)
+                    Author = Trim(reader.ReadString().ToString)
                 End If
                 If reader.Name.ToString() = "version" Then
-                    Version = Trim(reader.ReadElementString("version").ToString)
+                    Version = Trim(reader.ReadString().ToString)
                 End If
                 If reader.Name.ToString() = "date" Then
-                    [Date] = Trim(reader.ReadElementString("date").ToString)
+                    [Date] = Trim(reader.ReadString().ToString)
                 End If
                 If reader.Name.ToString() = "default-url" Then
-                    URL = Trim(reader.ReadElementString("default-url").ToString)
+                    URL = Trim(reader.ReadString().ToString)
                 End If
             End While
             reader.Close()
             reader = Nothing
         Catch ex As Exception
 
+        Finally
+            If reader IsNot Nothing Then reader.Close()
         End Try
     End Sub
 End Class

@@ -57,15 +57,17 @@ Public Class PluginTests
             Drawing.Graphics.FromImage(bmp).Clear(Drawing.Color.Red)
             bmp.Save(P(plugins, "alpha", "logo.bmp"), Drawing.Imaging.ImageFormat.Bmp)
         End Using
+        IO.Directory.CreateDirectory(P(plugins, "beta"))
+        IO.File.WriteAllText(P(plugins, "beta", "plugin.xml"), "<plugin><author>Bob</author><name>Beta</name><version>2.0</version><description>About Beta</description></plugin>")
         For Each folder In {"plain", "bin", "_svn", ".svn"}
             IO.Directory.CreateDirectory(P(plugins, folder))
         Next
         UI.Click(form, "btnPlugin_Click")
         Dim items = form.lstvPlugin.Items.Cast(Of ListViewItem).OrderBy(Function(i) i.Text).ToList()
-        Assert.Equal({"Alpha|About Alpha|1.0|Ann", "plain|||"}, items.Select(Function(i) String.Join("|", i.SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(s) s.Text))))
+        Assert.Equal({"Alpha|About Alpha|1.0|Ann", "Beta|About Beta|2.0|Bob", "plain|||"}, items.Select(Function(i) String.Join("|", i.SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(s) s.Text))))
         Dim icon = CType(form.lstvPlugin.SmallImageList.Images(items(0).ImageIndex), Drawing.Bitmap)
         Assert.Equal(Drawing.Color.Red.ToArgb(), icon.GetPixel(8, 8).ToArgb())
-        Assert.Equal("2 Records", form.ToolStripStatusLabel.Text)
+        Assert.Equal("3 Records", form.ToolStripStatusLabel.Text)
     End Sub
 
     <Fact>
@@ -106,10 +108,10 @@ Public Class PluginTests
         Assert.Equal({"10.txt", "9.txt", "plugin.xml"}, IO.Directory.GetFiles(P(plugins, "Delta")).Select(Function(f) IO.Path.GetFileName(f)).OrderBy(Function(f) f, StringComparer.Ordinal))
     End Sub
 
-    <Fact>
-    Public Sub InstallAspxOfAReinstallRunsOnceAndIsDeleted()
+    <Theory, InlineData(True), InlineData(False)>
+    Public Sub InstallAspxOfAReinstallOrNewInstallRunsOnceAndIsDeleted(reinstall As Boolean)
         Dim ran = P(root, "ran.txt")
-        Xml(P(plugins, "Echo"), "Echo", "1.0")
+        If reinstall Then Xml(P(plugins, "Echo"), "Echo", "1.0")
         Install(Zip("Echo", Sub(d)
             Xml(P(d, "Install"), "Echo", "1.0")
             IO.File.WriteAllText(P(d, "Install", "Install.aspx"), "<%@ Page Language=""C#"" %><% System.IO.File.AppendAllText(@""" & ran & """, ""ran;""); %>")
