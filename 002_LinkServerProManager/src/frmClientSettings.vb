@@ -60,13 +60,15 @@ Public Class frmClientSettings
         btnHideOffilneUsers.Enabled = False
 
         Dim obj As OM.OMLSDB.DTO.ClientSettings = gLS.GetClientSettings()
-        ' Without stored settings the form keeps its defaults, including idle at 5 minutes.
-        If obj Is Nothing Then Exit Sub
-        Me.txtVoiceServerIP.Text = obj.VoiceServerIp
-        Me.chkIdle.Checked = obj.Idle
-        Me.cboIdle.SelectedValue = obj.IdleMinutes
-        If cboIdle.SelectedValue Is Nothing Then cboIdle.SelectedValue = 0
-        Me.chkChangePassword.Checked = obj.ChangePassword
+        ' Without stored settings the form keeps its defaults, including idle at 5 minutes, and
+        ' still shows the server's hide-offline state below.
+        If obj IsNot Nothing Then
+            Me.txtVoiceServerIP.Text = obj.VoiceServerIp
+            Me.chkIdle.Checked = obj.Idle
+            Me.cboIdle.SelectedValue = obj.IdleMinutes
+            If cboIdle.SelectedValue Is Nothing Then cboIdle.SelectedValue = 5
+            Me.chkChangePassword.Checked = obj.ChangePassword
+        End If
 
         'load offline users/groups        
         If gLS.GetHideOfflineCount() > 0 Then
@@ -114,6 +116,7 @@ Public Class frmClientSettings
         Catch ex As Exception
             MsgBox(ex.Message)
         End Try
+        frm.Dispose()
         frm = Nothing
         Me.Cursor = Cursors.Default
 

@@ -51,9 +51,9 @@ Public Class frmDatabaseSettings
             ' type changes.
             ConfigOpt.SetOption("DatabaseType", databaseType)
             ConfigOpt.Store()
-            ' The model cache is cleared and the connection reopened only when the type actually
-            ' changes.
-            If oldDatabaseType <> databaseType Then
+            ' The model cache is cleared and the connection reopened only when the type or a
+            ' custom server field actually changes.
+            If cSaveResult Or oldDatabaseType <> databaseType Then
                 ClearDbCompiledModelCache()
                 OpenDBConnection()
                 MsgBox("You will need to restart Link Server Pro Service for the changes to take effect.", MsgBoxStyle.Information, "Linkserver Promanager")

@@ -119,6 +119,8 @@ Public Class SettingsTests
         d.txtPassw.Text = "wrong"
         Assert.Equal({"Login Failed"}, UI.Run(Sub() UI.Click(d, "btnCSSave_Click")))
         Assert.Equal("DB_PASSWORD", DecryptStr(ConfigOpt.GetOption("Passw"), "OM"))
+        d.txtPassw.Text = "DB_PASSWORD" : d.txtSQLConn.Text = "127.0.0.1"
+        Assert.Equal({RestartLinkServerMsg}, UI.Run(Sub() UI.Click(d, "btnCSSave_Click")))
     End Sub
 
     Private Sub Switch(custom As Boolean)
@@ -210,6 +212,13 @@ Public Class SettingsTests
             DirectCast(f, frmHideOfflineUsers).HideOfflineUsersList.Rows(0).Cells(0).Value = False
             DirectCast(f, frmHideOfflineUsers).Cancel_Button.PerformClick()
         End Sub)
+        UI.Click(c, "OK_Button_Click")
+        Assert.Equal(gLS.GetGroupList().Count + gLS.GetUserList().Count, gLS.GetHideOfflineCount())
+        Using db As New OM.OMLSEntities(OM.SqlServerConnectionString("localhost", "OMLs_admin_test", "om", "DB_PASSWORD"))
+            db.Database.ExecuteSqlCommand("DELETE FROM om_client_settings; ALTER TABLE om_client_settings AUTO_INCREMENT = 1")
+        End Using
+        c = New frmClientSettings
+        c.LoadData()
         UI.Click(c, "OK_Button_Click")
         Assert.Equal(gLS.GetGroupList().Count + gLS.GetUserList().Count, gLS.GetHideOfflineCount())
         gLS.RemoveAllHideOffline()
