@@ -114,7 +114,7 @@ Public Class frmGroup
         lstUsers.Sorting = SortOrder.None
         lstUsers.Items.Clear()
         For Each grp In grps
-            itm = lstUsers.Items.Add(String.Format(grp.GroupName), IMAGE.GROUP)
+            itm = lstUsers.Items.Add(grp.GroupName, IMAGE.GROUP)
             itm.Tag = grp.GroupID
             If gr Is Nothing Then Continue For
             If gr.Where(Function(r) r.RestrictionGroupID = grp.GroupID).Count > 0 Then

@@ -58,25 +58,26 @@ Public Class GroupsUsersTests
     <Fact>
     Public Sub GroupNewEditAndList()
         UI.Click(m, "btnGroups_Click")
-        Dim seen As New List(Of Object)
+        Dim seen As New List(Of Object), brace = gLS.AddGroup(New Group With {.GroupName = "gu {1}"})
         Dlg(Of frmGroup)("mnuGroupNew_Click", Sub(d)
             d.btnOk.PerformClick()
             d.txtGroupName.Text = "gu,Team"
             d.optGrandGroup.Checked = True
             d.lstUsers.FindItemWithText("Others").Checked = True
-            seen.AddRange({d.errP.GetError(d.txtGroupName), d.lstUsers.FindItemWithText("Others").Font.Bold})
+            seen.AddRange({d.errP.GetError(d.txtGroupName), d.lstUsers.FindItemWithText("Others").Font.Bold, d.lstUsers.FindItemWithText("gu {1}")?.Text})
             Ok(d)
         End Sub)
-        Assert.Equal({"Required!", True, "Grant: Others"}, seen.Append(Row("gu Team").SubItems(1).Text))
+        Assert.Equal({"Required!", True, "gu {1}", "Grant: Others"}, seen.Append(Row("gu Team").SubItems(1).Text))
         Pick("gu Team")
         Dlg(Of frmGroup)("mnuGroupEdit_Click", Sub(d)
             seen.Add(d.lstUsers.CheckedItems(0).Text)
             d.optDeniedGroup.Checked = True
             Ok(d)
         End Sub)
-        Assert.Equal({"Others", "Deny: Others", "DG"}, {seen(2), Row("gu Team").SubItems(1).Text, gLS.GetGroup("gu Team").FilterType})
+        Assert.Equal({"Others", "Deny: Others", "DG"}, {seen(3), Row("gu Team").SubItems(1).Text, gLS.GetGroup("gu Team").FilterType})
         UI.Click(m, "btnGroups_Click")
         Assert.Equal({"Deny: Others", ""}, {Row("gu Team").SubItems(1).Text, Row("Others").SubItems(1).Text})
+        gLS.DeleteGroup(brace)
     End Sub
 
     <Fact>
