@@ -64,6 +64,7 @@ Partial Public Class Main
                     lvi = lstvClusterLinkserver.Items.Add(.txtLinkserverIP.Text, "DISCONNECT_LS")
                     lvi.Tag = .Tag
                     lvi.SubItems.Add(.SHAREUSER)
+                    lvi.SubItems.Add(String.Empty)
                     dispCount()
 
                 End If

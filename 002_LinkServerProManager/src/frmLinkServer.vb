@@ -578,6 +578,7 @@ Public Class frmLinkServer
             ' Mono selects the cell's formatted text, which is no item of the bound combo.
             combo.SelectedValue = dgvClusterUsers.CurrentCell.Value
             AddHandler combo.SelectedValueChanged, New EventHandler(AddressOf GroupSelectionChanged)
+            RemoveHandler combo.Leave, New EventHandler(AddressOf RemoveGroupSelectionChangedHandler)
             AddHandler combo.Leave, New EventHandler(AddressOf RemoveGroupSelectionChangedHandler)
         End If
     End Sub
@@ -623,7 +624,7 @@ Public Class frmLinkServer
 
         Dim cell As DataGridViewCell = dgvClusterUsers.Rows(rowIndex).Cells(REMOTE_SHARE_USER.ErrorImage)
 
-        If CBool(chkCell.Value) AndAlso comboCell.Value = 0 Then
+        If CBool(chkCell.Value) AndAlso (comboCell.Value = 0 OrElse Not String.IsNullOrEmpty(msg)) Then
             cell.Value = SmallIconImageList.Images(IMAGE.ERROR_IMG)
             cell.ToolTipText = IIf(String.IsNullOrEmpty(msg), NO_GROUP_MESSAGE, msg)
         Else
@@ -742,6 +743,10 @@ Public Class frmLinkServer
 
                     'Update datagrid in frmmain
                     Main.UpdateClusterLinkserver(CLng(Me.Tag), txtLinkserverIP.Text)
+                Else
+                    btnCancelLSIP.Visible = True
+                    txtLinkserverIP.Visible = True
+                    lblLinkserverIP.Visible = False
                 End If
             Else
                 'Edit mode

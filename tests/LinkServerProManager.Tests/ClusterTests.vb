@@ -105,6 +105,9 @@ Public Class ClusterTests
         Row("10.4.0.1", True).Selected = True
         Assert.Empty(Dialog(Sub() UI.Click(main, "mnuClusterLinkserverEdit_Click"), Sub(d)
             UI.Click(d, "btnEditLSIP_Click")
+            d.txtLinkserverIP.Text = ""
+            UI.Click(d, "btnEditLSIP_Click")
+            seen.Add(d.txtLinkserverIP.Visible And d.btnCancelLSIP.Visible)
             d.txtLinkserverIP.Text = "10.4.0.2"
             UI.Click(d, "btnEditLSIP_Click")
             seen.AddRange({d.lblLinkserverIP.Text, main.lstvClusterLinkserver.SelectedItems(0).Text, gLS.GetClusterLinkserver(id).LinkserverIP})
@@ -117,7 +120,7 @@ Public Class ClusterTests
             d.chkAllUserAccept.Checked = True
             d.btnOk.PerformClick()
         End Sub))
-        Assert.Equal({"10.4.0.2", "10.4.0.2", "10.4.0.2", "Group required!", "", "ClSupport"}, seen)
+        Assert.Equal({True, "10.4.0.2", "10.4.0.2", "10.4.0.2", "Group required!", "", "ClSupport"}, seen)
         Assert.Equal({$"dave:True:{sales}", $"erin:True:{support}"}, Remote(id))
         Assert.Equal("Local: 1, Remote: All", Row("10.4.0.2").SubItems(1).Text)
     End Sub
