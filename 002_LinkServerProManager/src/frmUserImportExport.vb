@@ -207,7 +207,7 @@ Public Class frmUserImportExport
 
             ChangeNextSection()
         Catch ex As Exception
-
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "Linkserver Promanager")
         Finally
             btnNext.Enabled = True
         End Try
@@ -321,7 +321,7 @@ Public Class frmUserImportExport
         Try
             Dim csvSupport As New CSVImportExport()
             _CSVDataTable = csvSupport.CsvToDataTable(txtImportPath.Text)
-            Return True
+            Return _CSVDataTable IsNot Nothing
         Catch ex As Exception
             txtImportPath.Text = String.Empty
             MsgBox(ex.Message, MsgBoxStyle.Critical, "Linkserver Promanager")
@@ -522,7 +522,7 @@ Public Class frmUserImportExport
 
 
                     For i As Integer = 1 To 2
-
+                        ldapPath = IIf(icnt = 1, "LDAP", "GC")
                         Select Case substr
                             Case -2
                                 If i = 1 Then
