@@ -27,7 +27,7 @@ Module modCommon
             Dim installer As New OM.OMLSDB.DTO.InstallService
             ' An absent DatabaseType option is treated as "D".
             Dim ProviderByUser As String = ConfigOpt.GetOption("DatabaseType", "D")
-            If ProviderByUser = "D" Then
+            If ProviderByUser <> "D" Then
                 providerId = OM.OMLSDB.DTO.ProviderEnum.Sql
             End If
             installer.Initialize(providerId)
