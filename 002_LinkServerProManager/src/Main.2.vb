@@ -391,6 +391,7 @@ Partial Public Class Main
             '--------------------------------------
             'create thread for named pipe server
             _pipeThread = New Thread(AddressOf PipeServer)
+            _pipeThread.IsBackground = True
             _pipeThread.Start()
         End If
     End Sub
@@ -546,6 +547,7 @@ Partial Public Class Main
 
             Case "SERVICE"
                 If IsSelected Then
+                    mnuServiceProperties.Enabled = True
                     item = lstView.SelectedItems(0)
                     Select Case item.SubItems(1).Text.ToUpperInvariant
                         Case "RUNNING"

@@ -523,6 +523,7 @@ Partial Public Class Main
                 End If
             End If
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "Linkserver Promanager")
         Finally
             ' This disables the button after every attempt, including the busy path above. Editing
             ' the text enables it again.
