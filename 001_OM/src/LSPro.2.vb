@@ -94,6 +94,7 @@ Partial Public Class LSPro
                                 Exit For
                             Catch ex As Exception
                                 Console.WriteLine(String.Format("*** Error in ValidateAD: {0} - {1}", ldapPath, ex.Message))
+                                ldapConnection.Dispose()
                                 If InStr(ex.Message, "Logon failure:") > 0 Then
                                     isLogin = True
                                     Exit For

@@ -196,6 +196,7 @@ Partial Public Class LSPro
         End If
 
         Dim userID As Integer = GetUserID(userKey)
+        If GetUser(userID) Is Nothing Then Throw New LSProException("Invalid User")
         Dim photoRootPath As String = System.IO.Path.Combine(CURDIRPATH, "Profile")
         Dim photoMiniPath = System.IO.Path.Combine(photoRootPath, "mini")
         Dim filename As String = String.Empty
