@@ -255,7 +255,6 @@ Partial Public Class Main
         mnuClusterLinkserverNew_Click(Nothing, Nothing)
     End Sub
     Private Sub picAddClusterLinkserver_MouseHover(ByVal sender As Object, ByVal e As EventArgs) Handles picAddClusterLinkserver.MouseHover
-        Dim ttip As New System.Windows.Forms.ToolTip()
-        ttip.SetToolTip(picAddClusterLinkserver, "Add Cluster Linkserver")
+        ToolTip.SetToolTip(picAddClusterLinkserver, "Add Cluster Linkserver")
     End Sub
 End Class

@@ -301,6 +301,7 @@ Partial Public Class Main
         Try
             If MsgBox("Are you sure to delete this item(s) ?", MsgBoxStyle.YesNo, "Delete") = MsgBoxResult.Yes Then
                 Dim deleteIDs As List(Of Int32) = New List(Of Integer)
+                Dim deleteItems As New List(Of ListViewItem)
                 For Each itm As ListViewItem In lstView.SelectedItems
                     ' Rows with the "ADMIN" image key are skipped, so an admin account is never
                     ' deleted from here and stays listed. GetGenderKey gives that key only for
@@ -309,12 +310,16 @@ Partial Public Class Main
                         Continue For
                     Else
                         deleteIDs.Add(CInt(itm.Tag))
-                        itm.Remove()
+                        deleteItems.Add(itm)
                     End If
                 Next
                 ' All selected non-admin IDs go to the server in one call. No call is made when
                 ' only admins were selected.
                 If deleteIDs.Count > 0 Then gLS.DeleteUser(deleteIDs)
+                ' Rows go only after the server delete succeeded.
+                For Each itm As ListViewItem In deleteItems
+                    itm.Remove()
+                Next
                 ' Removing rows can bring the count under MaxUsers again, so the New item is
                 ' re-evaluated here.
                 ResetNewMenu()

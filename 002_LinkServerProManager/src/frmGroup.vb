@@ -135,8 +135,10 @@ Public Class frmGroup
 
     Private Sub lstUsers_ItemChecked(ByVal sender As Object, ByVal e As System.Windows.Forms.ItemCheckedEventArgs) Handles lstUsers.ItemChecked
 
-        ' Checked groups are shown in bold.
+        ' Checked groups are shown in bold; the replaced font is released unless it is the list's own.
+        Dim oldFont As Font = e.Item.Font
         e.Item.Font = New Font(lstUsers.Font, IIf(e.Item.Checked, FontStyle.Bold, FontStyle.Regular))
+        If oldFont IsNot lstUsers.Font Then oldFont.Dispose()
 
     End Sub
 

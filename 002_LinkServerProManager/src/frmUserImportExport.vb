@@ -464,6 +464,7 @@ Public Class frmUserImportExport
         Dim msg As String = String.Empty
         Dim ldapPath As String = String.Empty
         Dim bLogonFailure As Boolean = False
+        If _ADResultCollection IsNot Nothing Then _ADResultCollection.Dispose()
         _ADResultCollection = Nothing
 
         Try
@@ -572,6 +573,8 @@ Public Class frmUserImportExport
                             Exit For
                         Catch ex As Exception
                             msg = ex.Message
+                            mySearcher.Dispose()
+                            entry.Dispose()
                             If InStr(msg, "Logon failure:") > 0 Then
                                 bLogonFailure = True
                                 Exit For
