@@ -12,6 +12,9 @@ if [ ${#need[@]} -gt 0 ]; then
   DEBIAN_FRONTEND=noninteractive apt-get install -y "${need[@]}"
 fi
 export MONO_IOMAP=all
+# Mono's directory client aborts its reader thread when a connection closes; under the default hybrid suspend that
+# abort now and then kills the process (assertion on ThreadAbortException), under preemptive suspend it does not.
+export MONO_THREADS_SUSPEND=preemptive
 # MariaDB: the old_mode that MySql.Data 6.9.5 needs, then start the server and the user of database OMLs.
 cnf=/etc/mysql/mariadb.conf.d/99-om.cnf
 if [ ! -f $cnf ]; then
