@@ -21,7 +21,7 @@ Partial Public Class LSPro
                 Dim searcher As DirectoryServices.DirectorySearcher = Nothing
                 Dim ldapProt As String = String.Empty
                 Dim authen As Boolean = False
-                Dim isLogin As Boolean = False
+                Dim logonFailed As Boolean = False
                 Dim nativeObj As Object = Nothing
                 Dim adUser As User = Nothing
                 Dim port As Short
@@ -96,16 +96,16 @@ Partial Public Class LSPro
                                 Console.WriteLine(String.Format("*** Error in ValidateAD: {0} - {1}", ldapPath, ex.Message))
                                 ldapConnection.Dispose()
                                 If InStr(ex.Message, "Logon failure:") > 0 Then
-                                    isLogin = True
+                                    logonFailed = True
                                     Exit For
                                 End If
                             End Try
                         Next
                         If authen Then Exit For
-                        If isLogin Then Exit For
+                        If logonFailed Then Exit For
                     Next
                     If authen Then Exit For
-                    If isLogin Then Exit For
+                    If logonFailed Then Exit For
                 Next
 
                 If Not authen Then Continue For

@@ -39,7 +39,7 @@ Partial Public Class LSPro
             ' A grouped user whose group is filtered out is dropped by the join. Users with
             ' group_id 0 get empty group fields. Union also removes duplicate rows, and a null
             ' cluster link id becomes 0.
-            Dim i = (From u In users
+            Dim query = (From u In users
                     Join g In groups On u.group_id Equals g.group_id
                     Where u.is_online = isOnline And u.group_id > 0
                     Select New User() With {.UserID = u.user_id, .DisplayName = u.display_name, .GroupId = u.group_id, .GroupName = g.name, .UserName = u.login_name, .Password = u.password, .GenderName = u.gender, .Email = u.email, .Phone = u.mobile_phone, .TempFilterType = g.filter_type, .RoleName = u.role, .CreatedDate = u.created_date, .ClusterLinkserverID = If(u.cluster_linkserver_id.HasValue, u.cluster_linkserver_id, 0)}).Union(
@@ -47,7 +47,7 @@ Partial Public Class LSPro
                     Where uu.is_online = isOnline And uu.group_id = 0
                     Select New User() With {.UserID = uu.user_id, .DisplayName = uu.display_name, .GroupId = uu.group_id, .GroupName = "", .UserName = uu.login_name, .Password = uu.password, .GenderName = uu.gender, .Email = uu.email, .Phone = uu.mobile_phone, .TempFilterType = "", .RoleName = uu.role, .CreatedDate = uu.created_date, .ClusterLinkserverID = If(uu.cluster_linkserver_id.HasValue, uu.cluster_linkserver_id, 0)})
             ' Runs the query before the context is disposed.
-            Return i.ToArray()
+            Return query.ToArray()
 
         End Using
 

@@ -9,7 +9,7 @@ Partial Public Class LSPro
         Dim msg As String = requester
         If ValidateAccessToken(accessToken, msg, False) = False Then Return Nothing
         requester = msg
-        Dim shipper As User = GetUser(requester)
+        Dim requestUser As User = GetUser(requester)
         Dim dbSystemUsers As User()
         Using db As New OMLSEntities
             Dim u = From uu In db.om_user_master
@@ -31,7 +31,7 @@ Partial Public Class LSPro
                                .ClusterLinkserverID = If(uu.cluster_linkserver_id.HasValue = True, uu.cluster_linkserver_id, 0)
                            }
 
-            Dim cuteUser = From uu In db.om_user_master
+            Dim ungroupedUsers = From uu In db.om_user_master
                            Where (uu.group_id = 0) 'Trường hợp admin có group_id = 0 nhưng cần lấy để nhắn tin thảo luận
                            Select New User With
                             {
@@ -49,9 +49,9 @@ Partial Public Class LSPro
                                 .ClusterLinkserverID = If(uu.cluster_linkserver_id.HasValue = True, uu.cluster_linkserver_id, 0)
                             }
 
-            dbSystemUsers = u.Union(cuteUser).OrderBy(Function(m) m.DisplayName).ToArray()
+            dbSystemUsers = u.Union(ungroupedUsers).OrderBy(Function(m) m.DisplayName).ToArray()
 
-            GetAllUsers = GetFilterUsers(shipper, dbSystemUsers)
+            GetAllUsers = GetFilterUsers(requestUser, dbSystemUsers)
         End Using
     End Function
     Shared Sub UpdateUser(ByVal accessToken As String, ByVal userKey As String, ByVal user As User)
@@ -69,12 +69,12 @@ Partial Public Class LSPro
         End If
     End Function
     Shared Function DeleteUser(ByVal accessToken As String, ByVal userKey As String) As Boolean
-        Dim shipperID As Integer
+        Dim userID As Integer
         Try
             If IsAdminOrManagerUser(accessToken) = False Then Throw New LSProException("Invalid Authentication")
-            shipperID = GetUserID(userKey)
+            userID = GetUserID(userKey)
             Using db As New OMLSEntities
-                Dim userDb As om_user_master = db.om_user_master.Where(Function(u) u.user_id = shipperID).FirstOrDefault
+                Dim userDb As om_user_master = db.om_user_master.Where(Function(u) u.user_id = userID).FirstOrDefault
                 If Not userDb Is Nothing Then
                     If userDb.role = "A" Then Throw New LSProException("Admin role user can not be deleted.")
 

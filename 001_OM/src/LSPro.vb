@@ -45,7 +45,7 @@ Partial Public Class LSPro
                 Else
                     role = "U"
                 End If
-                Dim dbuser1 As New om_user_master With {
+                Dim newDbUser As New om_user_master With {
                     .display_name = user.DisplayName, .created_date = Now(), .group_id = groupId, .login_name _
                         = user.UserName, .password = user.Password, .gender = gender, .role = role, _
                         .local_time_zone = user.LocalTimeZone, .time_zone_value = user.TimeZoneValue, _
@@ -55,10 +55,10 @@ Partial Public Class LSPro
                         .is_activedirectoryuser = isActiveDirectoryUser
                     }
 
-                db.AddToom_user_master(dbuser1)
+                db.AddToom_user_master(newDbUser)
                 db.SaveChanges()
-                user.UserKey = LSPro.EncryptUserKey(dbuser1.user_id)
-                OLSPROSERVICE.ChangeUser(OM.LinkServerPro.UserState.NewUser, dbuser1.user_id)
+                user.UserKey = LSPro.EncryptUserKey(newDbUser.user_id)
+                OLSPROSERVICE.ChangeUser(OM.LinkServerPro.UserState.NewUser, newDbUser.user_id)
             End If
         End Using
         Return user
