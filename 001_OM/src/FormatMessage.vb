@@ -6,7 +6,6 @@ Friend Class FormatMessage
     ''' positions.
     ''' </summary>
     Public Shared Function LSFormat(ByVal fromUser As String, ByVal touser As String, ByVal mode As Commands.LS_MODE, ByVal message As String, ByVal groupKey As String, Optional ByVal subject As String = "") As String
-        Dim sRet As String = String.Empty
         Dim lst As New Commands.DataPacket
         Dim iLen As Short
         Select Case mode
@@ -121,8 +120,7 @@ Friend Class FormatMessage
         End Select
         ' The ";" terminator is appended after ReplaceData, which turns every ";" inside fields
         ' into ">H>". Appending it first would escape the terminator as well.
-        sRet = Func.ReplaceData(Func.SerializePacket(lst, iLen)) + ";"
-        Return sRet
+        Return Func.ReplaceData(Func.SerializePacket(lst, iLen)) + ";"
     End Function
     Private Shared Function FormatOfflineMessage(ByVal displayName As String, ByVal message As String)
         Return String.Format("Offline Message from : {0}{1}Posted Date : {2}{3}{4}", displayName, vbCrLf, Now, vbCrLf, message)

@@ -105,8 +105,7 @@ exitexit:
         str = Replace(str, "^", ">Z>")
         str = Replace(str, ";", ">H>")
         str = Replace(str, "<D<", "^")
-        ReplaceData = str
-        Return ReplaceData
+        Return str
     End Function
 
 

@@ -22,7 +22,6 @@ Partial Public Class LSPro
                 Dim ldapProt As String = String.Empty
                 Dim authen As Boolean = False
                 Dim logonFailed As Boolean = False
-                Dim nativeObj As Object = Nothing
                 Dim adUser As User = Nothing
                 Dim port As Short
                 'Auth: Connection
@@ -206,7 +205,7 @@ Partial Public Class LSPro
             Using db As New OMLSEntities
                 Try
                     Dim countUsers = db.om_user_master.Where(Function(u) u.user_id = userID AndAlso (u.role = "A" Or u.role = "M")).Count()
-                    Return IIf(countUsers > 0, True, False)
+                    Return countUsers > 0
                 Catch ex As Exception
                 End Try
             End Using
@@ -224,7 +223,7 @@ Partial Public Class LSPro
             Using db As New OMLSEntities
                 Try
                     Dim countUsers = db.om_user_master.Where(Function(u) u.user_id = userID AndAlso u.role = "A").Count()
-                    Return IIf(countUsers > 0, True, False)
+                    Return countUsers > 0
                 Catch ex As Exception
                 End Try
             End Using
@@ -242,7 +241,7 @@ Partial Public Class LSPro
             Using db As New OMLSEntities
                 Try
                     Dim countUsers = db.om_user_master.Where(Function(u) u.user_id = userID AndAlso u.role = "M").Count()
-                    Return IIf(countUsers > 0, True, False)
+                    Return countUsers > 0
                 Catch ex As Exception
                 End Try
             End Using
@@ -263,7 +262,7 @@ Partial Public Class LSPro
         If ValidateAccessToken(accessToken, tokenUserID) AndAlso tokenUserID = userID Then
             Using db As New OMLSEntities
                 Dim countUsers As Short = db.om_user_master.Where(Function(u) u.user_id = userID And u.role = "A").Count()
-                Return IIf(countUsers > 0, True, False)
+                Return countUsers > 0
             End Using
         End If
         Return Nothing

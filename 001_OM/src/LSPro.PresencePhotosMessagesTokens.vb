@@ -69,7 +69,7 @@ Partial Public Class LSPro
                 ' change page index to 0 based
                 pageIndex = pageIndex - 1
 
-                users = onlineUsers.Select(Function(u) u).Skip(pageIndex * pageSize).Take(pageSize).ToArray()
+                users = onlineUsers.Skip(pageIndex * pageSize).Take(pageSize).ToArray()
             End If
         Catch ex As Exception
             WriteLog("GetOnlineUsers: " & ex.Message)
@@ -249,9 +249,7 @@ Partial Public Class LSPro
             Dim _numBytes As Integer = _fInfo.Length
             Dim _fStream As New System.IO.FileStream(ImageFilePath, IO.FileMode.Open, IO.FileAccess.Read)
             Dim _binaryReader As New IO.BinaryReader(_fStream)
-            _tempByte = _binaryReader.ReadBytes(Convert.ToInt32(_numBytes))
-            _fInfo = Nothing
-            _numBytes = 0
+            _tempByte = _binaryReader.ReadBytes(_numBytes)
             _fStream.Close()
             _fStream.Dispose()
             _binaryReader.Close()
@@ -528,7 +526,7 @@ Partial Public Class LSPro
 
             ' check whether user is connected to link server
             ' since it is declared optional :: msgMat.Length might be less
-            If msgMat.Length > 4 Then connectedToLS = IIf(Val(msgMat(4)) = 1, False, True)
+            If msgMat.Length > 4 Then connectedToLS = Val(msgMat(4)) <> 1
 
             ' validate user
             If Not CheckUserExists(msgMat(2)) Then

@@ -116,7 +116,7 @@ Partial Public Class LSPro
             Using db = New OMLSEntities()
                 ret = (From u In db.om_user_master
                                   Where u.user_id = userID).Count
-                result = IIf(ret > 0, True, False)
+                result = ret > 0
             End Using
         Catch ex As Exception
             WriteLog("CheckUserExists: " & ex.Message)

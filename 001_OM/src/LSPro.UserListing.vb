@@ -79,7 +79,7 @@ Partial Public Class LSPro
         Dim group As Group = LSPro.GetGroup(groupID)
         If group IsNot Nothing Then
             If group.RestrictionGroupKeys IsNot Nothing Then
-                filterGroups = String.Join(",", group.RestrictionGroupKeys.Select(Function(i) i).ToArray())
+                filterGroups = String.Join(",", group.RestrictionGroupKeys)
             End If
 
         End If

@@ -124,7 +124,6 @@ Partial Public Class LSPro
         Dim packetSend As New Commands.DataPacket()
         Dim returnstr = ""
         Dim plainTextPassword = password
-        Dim newPassword = ""
         Try
             Dim isValid = CheckValidation(userName, password)
 
