@@ -11,59 +11,59 @@ Friend Class FormatMessage
         Select Case mode
             ' With zero fields the packet is the command character alone.
             Case Commands.LS_MODE.NoOperation
-                lst.Command = Convert.ToChar(121)
+                lst.Command = Convert.ToChar(Commands.CAD.NoOperation)
                 iLen = 0
             Case Commands.LS_MODE.ChangeStatus
-                lst.Command = Convert.ToChar(6)
+                lst.Command = Convert.ToChar(Commands.CAD.ChangeStatus)
                 lst.Data1 = fromUser
                 lst.Data2 = ChangeStatus(message)
                 iLen = 2
             Case Commands.LS_MODE.ChangePersonalStatus
-                lst.Command = Convert.ToChar(6)
+                lst.Command = Convert.ToChar(Commands.CAD.ChangeStatus)
                 lst.Data1 = fromUser
                 lst.Data2 = message
                 lst.Data3 = "C"
                 iLen = 3
             Case Commands.LS_MODE.ChangeGroup
-                lst.Command = Convert.ToChar(54)
+                lst.Command = Convert.ToChar(Commands.CAD.ChangeGroup)
                 lst.Data1 = fromUser
                 lst.Data2 = message
                 iLen = 2
             Case Commands.LS_MODE.ChangeName
-                lst.Command = Convert.ToChar(8)
+                lst.Command = Convert.ToChar(Commands.CAD.ChangeName)
                 lst.Data1 = fromUser
                 lst.Data2 = message
                 iLen = 2
             Case Commands.LS_MODE.Chat
-                lst.Command = Convert.ToChar(1)
+                lst.Command = Convert.ToChar(Commands.CAD.Chat)
                 lst.Data1 = message
                 lst.Data2 = fromUser
                 iLen = 2
             Case Commands.LS_MODE.GroupChat
-                lst.Command = Convert.ToChar(58)
+                lst.Command = Convert.ToChar(Commands.CAD.GroupChat)
                 lst.Data1 = message
                 lst.Data2 = fromUser
                 lst.Data3 = groupKey
                 iLen = 3
             Case Commands.LS_MODE.GroupChatInvite
-                lst.Command = Convert.ToChar(64)
+                lst.Command = Convert.ToChar(Commands.CAD.GroupChatInvite)
                 lst.Data1 = LSPro.GetUserIDs(message)
                 lst.Data2 = fromUser
                 lst.Data3 = groupKey
                 iLen = 3
             Case Commands.LS_MODE.GroupUserAdd
-                lst.Command = Convert.ToChar(96)
+                lst.Command = Convert.ToChar(Commands.CAD.GroupUserAdd)
                 lst.Data1 = groupKey
                 lst.Data2 = fromUser
                 iLen = 2
             Case Commands.LS_MODE.GroupUserRemove
-                lst.Command = Convert.ToChar(97)
+                lst.Command = Convert.ToChar(Commands.CAD.GroupUserRemove)
                 lst.Data1 = LSPro.GetUserIDs(message)
                 lst.Data2 = fromUser
                 lst.Data3 = groupKey
                 iLen = 3
             Case Commands.LS_MODE.Announcement
-                lst.Command = Convert.ToChar(52)
+                lst.Command = Convert.ToChar(Commands.CAD.ReceiveMail)
                 lst.Data1 = message
                 lst.Data2 = CStr(Now())
                 lst.Data3 = fromUser
@@ -71,7 +71,7 @@ Friend Class FormatMessage
                 lst.Data7 = GetNickName(fromUser)
                 iLen = 7
             Case Commands.LS_MODE.Mail
-                lst.Command = Convert.ToChar(52)
+                lst.Command = Convert.ToChar(Commands.CAD.ReceiveMail)
                 lst.Data1 = message
                 lst.Data2 = CStr(Now())
                 lst.Data3 = fromUser
@@ -81,7 +81,7 @@ Friend Class FormatMessage
                 lst.Data9 = "L"
                 iLen = 9
             Case Commands.LS_MODE.OfflineAnnouncement
-                lst.Command = Convert.ToChar(53)
+                lst.Command = Convert.ToChar(Commands.CAD.Offlinemail)
                 lst.Data1 = message
                 lst.Data2 = fromUser
                 lst.Data8 = GetNickName(fromUser)
@@ -89,7 +89,7 @@ Friend Class FormatMessage
                 lst.Data12 = "A"
                 iLen = 12
             Case Commands.LS_MODE.OfflineMail
-                lst.Command = Convert.ToChar(53)
+                lst.Command = Convert.ToChar(Commands.CAD.Offlinemail)
                 lst.Data1 = message
                 lst.Data2 = fromUser
                 lst.Data3 = "LinkServer"
@@ -102,7 +102,7 @@ Friend Class FormatMessage
                 lst.Data12 = "M"
                 iLen = 12
             Case Commands.LS_MODE.OfflineMessage
-                lst.Command = Convert.ToChar(60)
+                lst.Command = Convert.ToChar(Commands.CAD.OfflineMsg)
                 lst.Data2 = fromUser
                 lst.Data5 = GetNickName(fromUser)
                 ' Data5 is filled first because the offline text embeds the nickname taken from
@@ -110,12 +110,12 @@ Friend Class FormatMessage
                 lst.Data1 = CStr(FormatOfflineMessage(lst.Data5, message))
                 iLen = 5
             Case Commands.LS_MODE.Buzz
-                lst.Command = Convert.ToChar(78)
+                lst.Command = Convert.ToChar(Commands.CAD.SendBuzz)
                 lst.Data1 = String.Empty
                 lst.Data2 = fromUser
                 iLen = 2
             Case Commands.LS_MODE.Logout
-                lst.Command = Convert.ToChar(82)
+                lst.Command = Convert.ToChar(Commands.CAD.LogoutRemote)
                 iLen = 0
         End Select
         ' The ";" terminator is appended after ReplaceData, which turns every ";" inside fields

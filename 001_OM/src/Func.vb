@@ -115,13 +115,13 @@ exitexit:
     ''' </summary>
     Public Shared Function GetFlag(ByVal toID As String, ByVal type As Commands.LS_MODE) As UShort
         Select Case type
-            Case Commands.LS_MODE.NoOperation : Return 5
-            Case Commands.LS_MODE.ChangeStatus, Commands.LS_MODE.ChangePersonalStatus, Commands.LS_MODE.ChangeGroup, Commands.LS_MODE.ChangeName : Return 6
-            Case Commands.LS_MODE.OfflineAnnouncement, Commands.LS_MODE.OfflineMail, Commands.LS_MODE.OfflineMessage : Return 17
+            Case Commands.LS_MODE.NoOperation : Return Commands.MESSAGE_TYPE.Others
+            Case Commands.LS_MODE.ChangeStatus, Commands.LS_MODE.ChangePersonalStatus, Commands.LS_MODE.ChangeGroup, Commands.LS_MODE.ChangeName : Return Commands.MESSAGE_TYPE.Local_User_Process
+            Case Commands.LS_MODE.OfflineAnnouncement, Commands.LS_MODE.OfflineMail, Commands.LS_MODE.OfflineMessage : Return Commands.MESSAGE_TYPE.OFFLINE_MESSAGE
             ' The part of toID before the first "_" is compared with LINKSERVERID. With
             ' LINKSERVERID 7, "7_15" gives 12 and "8_15" gives 2. A non-numeric prefix makes CDbl
             ' throw.
-            Case Else : If modCommon.LINKSERVERID = CDbl(toID.Split("_"c)(0)) Then Return 12 Else Return 2
+            Case Else : If modCommon.LINKSERVERID = CDbl(toID.Split("_"c)(0)) Then Return Commands.MESSAGE_TYPE.Local_Single_User Else Return Commands.MESSAGE_TYPE.Single_User
         End Select
     End Function
 
