@@ -14,7 +14,7 @@ Public Class WinListener
 
     Private _socket As Socket
 
-    Private _p As OMConnection.ProcessAnonymousDataDeligate
+    Private _processAnonymousData As OMConnection.ProcessAnonymousDataDeligate
     Private _forWeb As Boolean = False
     Private _validate As Listener.ValidateDeligate
 
@@ -29,7 +29,7 @@ Public Class WinListener
         Try
             _ipEndPt = ipEndPt
 
-            _p = processAnonymousData
+            _processAnonymousData = processAnonymousData
             _validate = v
             _forWeb = ForWeb
 
@@ -71,14 +71,14 @@ Public Class WinListener
 
     Private Sub WinSocketClientConnect(ar As IAsyncResult)
 
-        Dim ex As String = String.Empty
+        Dim exceptMessage As String = String.Empty
 
         Dim sock As WinSocket = Nothing
         Dim accepting As Boolean = False
 
         Try
 
-            sock = New WinSocket(_socket.EndAccept(ar), _p, _pool)
+            sock = New WinSocket(_socket.EndAccept(ar), _processAnonymousData, _pool)
 
             ' Accepting again before validation means a blocked or slow client does not delay the
             ' next connection.
@@ -127,21 +127,21 @@ Public Class WinListener
                 Exit Sub
             End If
 
-            ex = e.Message
+            exceptMessage = e.Message
 
             'SocketException.ErrorCode property
 
             If (e.GetType.Equals(GetType(SocketException))) Then
                 AppendFile("Its SocketException")
-                ex = ex & vbNewLine & String.Format("ErrorCode: {0}", CType(e, SocketException).ErrorCode)
+                exceptMessage = exceptMessage & vbNewLine & String.Format("ErrorCode: {0}", CType(e, SocketException).ErrorCode)
             Else
                 AppendFile("Its not SocketException")
             End If
 
-            If Not e.InnerException Is Nothing Then ex = ex & vbNewLine & e.InnerException.ToString
-            If Not e.StackTrace Is Nothing Then ex = ex & vbNewLine & e.StackTrace.ToString
+            If Not e.InnerException Is Nothing Then exceptMessage = exceptMessage & vbNewLine & e.InnerException.ToString
+            If Not e.StackTrace Is Nothing Then exceptMessage = exceptMessage & vbNewLine & e.StackTrace.ToString
 
-            AppendFile(String.Format("*** Error on WinSocketClientConnect: {0}", ex))
+            AppendFile(String.Format("*** Error on WinSocketClientConnect: {0}", exceptMessage))
 
             Try
 
@@ -174,7 +174,7 @@ Public Class WinListener
     Private Sub WinSocketWebClientConnect(ar As IAsyncResult)
 
         Try
-            Dim sock As WinSocket = New WinSocket(_socket.EndAccept(ar), _p, _pool)
+            Dim sock As WinSocket = New WinSocket(_socket.EndAccept(ar), _processAnonymousData, _pool)
 
         Catch e As Exception
             If (_selfStop) Then

@@ -176,7 +176,7 @@ Public Class WinSocket
 
     Public Overrides Sub Send(m As Message)
 
-        Dim act As Integer = 0
+        Dim queued As Integer = 0
 
         Try
             If _connection.Connected Then
@@ -185,12 +185,12 @@ Public Class WinSocket
                 ' starts sending. Otherwise SendCallBackProcessing drains the queue. Both are done
                 ' under the queue's lock, so no other Send or WriteQueuePull comes between them.
                 SyncLock Me
-                    act = WriteQueueCount()
+                    queued = WriteQueueCount()
 
                     WriteQueueAdd(m, 1024)
                 End SyncLock
 
-                If (act = 0) Then
+                If (queued = 0) Then
                     SendFromQueue()
                 End If
 

@@ -432,11 +432,11 @@ Namespace OMUser
                     _fromUser = Nothing
                 End If
                 If Not _toUsers Is Nothing Then
-                    For Each tUserKey As User In _toUsers.Values
-                        RemoveHandler tUserKey.Received, AddressOf ReceiverOnReceived
-                        RemoveHandler tUserKey.Disconnected, AddressOf ReceiverOnDisconnected
-                        tUserKey.CloseConnection()
-                        tUserKey = Nothing
+                    For Each tUser As User In _toUsers.Values
+                        RemoveHandler tUser.Received, AddressOf ReceiverOnReceived
+                        RemoveHandler tUser.Disconnected, AddressOf ReceiverOnDisconnected
+                        tUser.CloseConnection()
+                        tUser = Nothing
                     Next
                     _toUsers.Clear()
                     _toUsers = Nothing

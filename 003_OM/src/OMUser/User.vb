@@ -84,9 +84,9 @@ Namespace OMUser
             Try
                 If mFiles.ContainsKey(fr.FileKey) Then
                     Try
-                        Dim le As FileRouter = mFiles(fr.FileKey)
-                        If Not le Is Nothing Then
-                            le.CloseTransfer(False)
+                        Dim oldRouter As FileRouter = mFiles(fr.FileKey)
+                        If Not oldRouter Is Nothing Then
+                            oldRouter.CloseTransfer(False)
                         End If
                     Catch ex As Exception
 
