@@ -370,7 +370,7 @@ Namespace OMUser
                     If received(0) >= 70 And received(0) <= 76 Then
                         Dim i As Integer
                         For i = 0 To received.Length - 1
-                            If (received(i) = 3) And (received(i + 1) > 200) Then
+                            If (received(i) = Func.ETX) And (received(i + 1) > 200) Then
                                 Dim j As Integer = i
                             End If
                         Next
