@@ -29,8 +29,7 @@ Public Class frmLinkServer
 
     ''' <summary>
     ''' Values are cell indexes into dgvUsers and must follow the column order built in
-    ''' LoadLocalShareUsers; code below also uses the literal indexes 2, 3 and 4 for Checkbox,
-    ''' DisplayName and GroupName.
+    ''' LoadLocalShareUsers.
     ''' </summary>
     Enum LOCAL_SHARE_USER
         UserId
@@ -309,7 +308,7 @@ Public Class frmLinkServer
         For i As Integer = 0 To dgvUsers.RowCount - 1
             Dim row As DataGridViewRow = dgvUsers.Rows(i)
 
-            If isAutoAccept OrElse CBool(row.Cells(2).Value) Then
+            If isAutoAccept OrElse CBool(row.Cells(LOCAL_SHARE_USER.Checkbox).Value) Then
                 shareUsers.Add(New ShareUser With {.UserID = CInt(row.Cells(LOCAL_SHARE_USER.UserId).Value),
                                                    .DisplayName = CStr(row.Cells(LOCAL_SHARE_USER.DisplayName).Value),
                                                    .GroupID = Nothing,
@@ -330,8 +329,8 @@ Public Class frmLinkServer
             For Each row As DataGridViewRow In dgvUsers.Rows
                 row.DefaultCellStyle.BackColor = Color.FromKnownColor(KnownColor.ControlLight)
                 row.Cells(LOCAL_SHARE_USER.Checkbox).Value = True
-                row.Cells(3).Style.Font = New System.Drawing.Font(dgvUsers.Font, System.Drawing.FontStyle.Bold)
-                row.Cells(4).Style.Font = New System.Drawing.Font(dgvUsers.Font, System.Drawing.FontStyle.Bold)
+                row.Cells(LOCAL_SHARE_USER.DisplayName).Style.Font = New System.Drawing.Font(dgvUsers.Font, System.Drawing.FontStyle.Bold)
+                row.Cells(LOCAL_SHARE_USER.GroupName).Style.Font = New System.Drawing.Font(dgvUsers.Font, System.Drawing.FontStyle.Bold)
                 row.Cells(LOCAL_SHARE_USER.Checkbox).ReadOnly = True
             Next
         Else
@@ -361,8 +360,8 @@ Public Class frmLinkServer
         Dim row As DataGridViewRow = dgvUsers.Rows(e.RowIndex)
 
         'LoadData() required this code to change Bold of Checked User
-        row.Cells(3).Style.Font = New System.Drawing.Font(dgvUsers.Font, IIf(CBool(row.Cells(e.ColumnIndex).Value), System.Drawing.FontStyle.Bold, System.Drawing.FontStyle.Regular))
-        row.Cells(4).Style.Font = New System.Drawing.Font(dgvUsers.Font, IIf(CBool(row.Cells(e.ColumnIndex).Value), System.Drawing.FontStyle.Bold, System.Drawing.FontStyle.Regular))
+        row.Cells(LOCAL_SHARE_USER.DisplayName).Style.Font = New System.Drawing.Font(dgvUsers.Font, IIf(CBool(row.Cells(e.ColumnIndex).Value), System.Drawing.FontStyle.Bold, System.Drawing.FontStyle.Regular))
+        row.Cells(LOCAL_SHARE_USER.GroupName).Style.Font = New System.Drawing.Font(dgvUsers.Font, IIf(CBool(row.Cells(e.ColumnIndex).Value), System.Drawing.FontStyle.Bold, System.Drawing.FontStyle.Regular))
     End Sub
 
     ''' <summary>
@@ -385,8 +384,8 @@ Public Class frmLinkServer
         For Each row As DataGridViewRow In dgvUsers.Rows
 
             If CBool(row.Cells(LOCAL_SHARE_USER.Checkbox).Value) Then
-                row.Cells(3).Style.Font = New System.Drawing.Font(dgvUsers.Font, System.Drawing.FontStyle.Bold)
-                row.Cells(4).Style.Font = New System.Drawing.Font(dgvUsers.Font, System.Drawing.FontStyle.Bold)
+                row.Cells(LOCAL_SHARE_USER.DisplayName).Style.Font = New System.Drawing.Font(dgvUsers.Font, System.Drawing.FontStyle.Bold)
+                row.Cells(LOCAL_SHARE_USER.GroupName).Style.Font = New System.Drawing.Font(dgvUsers.Font, System.Drawing.FontStyle.Bold)
                 If optAllUser.Checked Then
                     row.Cells(LOCAL_SHARE_USER.Checkbox).ReadOnly = True
                 End If
