@@ -604,7 +604,7 @@ Public Class frmLinkServer
             ' SelectedValue 0 means no group. The icon shows for an accepted row with no group or
             ' with a server message.
             If CBool(chkCell.Value) AndAlso
-               (combo.SelectedValue = 0 OrElse Not String.IsNullOrEmpty(CType(msg, String))) Then
+               (combo.SelectedValue = 0 OrElse Not String.IsNullOrEmpty(msg)) Then
                 cell.Value = SmallIconImageList.Images(IMAGE.ERROR_IMG)
                 cell.ToolTipText = IIf(String.IsNullOrEmpty(msg), NO_GROUP_MESSAGE, msg)
             Else
