@@ -108,7 +108,7 @@ Partial Public Class Main
         frm = Nothing
 
     End Sub
-    Public Sub UpdateClusterLinkserver(ByVal clusterLinkerverIP As Long, ByVal clusterLinkserverIP As String)
+    Public Sub UpdateClusterLinkserver(ByVal clusterLinkserverID As Long, ByVal clusterLinkserverIP As String)
 
         If lstvClusterLinkserver.SelectedItems.Count = 0 Then Return
         Dim lvi As ListViewItem = lstvClusterLinkserver.SelectedItems(0)

@@ -417,7 +417,7 @@ Partial Public Class Main
 
         lstView.Tag = "LS"
         Dim oE As String
-        Dim m As String
+        Dim LDAPHostName As String
 
         Dim oKey As RegistryKey = Registry.LocalMachine.OpenSubKey("Software\Microsoft\Mtqsn", True)
 
@@ -447,12 +447,12 @@ Partial Public Class Main
 
         ' There is no separate flag for directory login. It counts as enabled whenever an LDAP
         ' host name is stored.
-        m = ConfigOpt.GetOption("LDAPHOSTNAME", "")
+        LDAPHostName = ConfigOpt.GetOption("LDAPHOSTNAME", "")
         chkADAuthentication.Checked = False
         txtLDAPHostName.Text = String.Empty
-        If Not String.IsNullOrEmpty(m) Then
+        If Not String.IsNullOrEmpty(LDAPHostName) Then
             chkADAuthentication.Checked = True
-            txtLDAPHostName.Text = m
+            txtLDAPHostName.Text = LDAPHostName
         End If
         chkADAuthentication_CheckedChanged(Nothing, Nothing)
 

@@ -60,7 +60,7 @@ Partial Public Class Main
 #Region "Initializing Form"
 
     Private Sub Main_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim tmpStr As String
+        Dim cmdArg As String
 
         ' Row 0 is the only service row. Columns are: service name, display name, description,
         ' ports and executable file name. It must be filled before btnServices_Click loads the
@@ -116,8 +116,8 @@ Partial Public Class Main
         ' An argument starting with "uninstall" stops the listed services and then closes the
         ' console. The services view is opened first when another view is showing (under Mono a
         ' list that was never shown reports no selected rows).
-        For Each tmpStr In System.Environment.GetCommandLineArgs()
-            If tmpStr.StartsWith("uninstall") Then
+        For Each cmdArg In System.Environment.GetCommandLineArgs()
+            If cmdArg.StartsWith("uninstall") Then
                 If lstView.Tag <> "SERVICE" Then btnServices_Click(Nothing, Nothing)
                 Dim item As ListViewItem
                 For Each item In lstView.Items
@@ -512,13 +512,13 @@ Partial Public Class Main
 
     Private Sub lstView_ItemSelectionChanged(ByVal sender As Object, ByVal e As System.Windows.Forms.ListViewItemSelectionChangedEventArgs) Handles lstView.ItemSelectionChanged
         Dim IsSelected As Boolean
-        Dim SelecteCount As Integer
+        Dim SelectedCount As Integer
         Dim item As ListViewItem
 
 
-        SelecteCount = lstView.SelectedItems.Count
+        SelectedCount = lstView.SelectedItems.Count
 
-        IsSelected = (SelecteCount > 0)
+        IsSelected = (SelectedCount > 0)
 
         Select Case lstView.Tag
             Case "GROUP"
@@ -529,13 +529,13 @@ Partial Public Class Main
                 mnuUserEdit.Enabled = IsSelected
                 mnuUserDelete.Enabled = IsSelected
 
-                If SelecteCount > 1 Then
+                If SelectedCount > 1 Then
                     'just one item can be edit at a time
                     mnuUserEdit.Enabled = False
                 End If
 
                 ' Delete is blocked when the single selected row carries the ADMIN image key.
-                If IsSelected AndAlso SelecteCount = 1 Then
+                If IsSelected AndAlso SelectedCount = 1 Then
                     If lstView.SelectedItems(0).ImageKey = "ADMIN" Then
                         mnuUserDelete.Enabled = False
                     End If
@@ -674,7 +674,7 @@ Partial Public Class Main
     Private Sub mnuServiceStart_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuServiceStart.Click
         Dim index As Integer
         Dim pPath As String
-        Dim tmpVar As Boolean = False
+        Dim isLicensed As Boolean = False
 
         If lstView.SelectedItems.Count = 0 Then
             Exit Sub
@@ -694,12 +694,12 @@ Partial Public Class Main
 
             'Check license
             If Not CheckVersionLicense(True) Then
-                ' Leaves without installing. tmpVar stays False, so the status text is not
+                ' Leaves without installing. isLicensed stays False, so the status text is not
                 ' refreshed.
                 Exit Try
             End If
 
-            tmpVar = True
+            isLicensed = True
 
             ' When InstallService returns False the row keeps its previous status.
             If InstallService(m_services(index, 0), m_services(index, 1), m_services(index, 2), pPath) Then
@@ -723,7 +723,7 @@ Partial Public Class Main
         Call lstView_ItemSelectionChanged(Nothing, Nothing)
         Me.Cursor = Cursors.Default
 
-        If tmpVar Then
+        If isLicensed Then
             RefreshStatusText()
         End If
         ' 10000 ms = 10 s. _refreshTimerElapsed puts _refreshInterval back on the next tick.

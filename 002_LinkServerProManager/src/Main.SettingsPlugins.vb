@@ -510,10 +510,10 @@ Partial Public Class Main
 
     Private Sub ExecuteInstallAspx(ByVal pluginName As String, ByVal pluginPath As String)
         Dim installFilePath As String = System.IO.Path.Combine(pluginPath, "Install.aspx")
-        Dim servderName As String = System.Net.Dns.GetHostByName(System.Net.Dns.GetHostName()).AddressList.GetValue(0).ToString()
+        Dim serverName As String = System.Net.Dns.GetHostByName(System.Net.Dns.GetHostName()).AddressList.GetValue(0).ToString()
 
         Dim installURL As String
-        Dim serverUrl As String = String.Format("{0}:{1}", servderName, PluginUpdateServerPort)
+        Dim serverUrl As String = String.Format("{0}:{1}", serverName, PluginUpdateServerPort)
         Try
 
             If File.Exists(installFilePath) Then
