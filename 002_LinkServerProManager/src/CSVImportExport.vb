@@ -54,7 +54,7 @@ Public Class CSVImportExport
     End Sub
 
     Public Function CsvToDataTable(ByVal filename As String) As DataTable
-        Dim dwmData As New DataSet
+        Dim dsUsers As New DataSet
         If String.IsNullOrEmpty(filename) Then
             MsgBox("File is required!")
             Return Nothing
@@ -65,7 +65,7 @@ Public Class CSVImportExport
         End If
 
         ' The first line gives the column names; every field is read as text.
-        Dim table As DataTable = dwmData.Tables.Add("Users")
+        Dim table As DataTable = dsUsers.Tables.Add("Users")
         Using parser As New FileIO.TextFieldParser(filename)
             parser.SetDelimiters(",")
             parser.HasFieldsEnclosedInQuotes = True
@@ -78,7 +78,7 @@ Public Class CSVImportExport
                 table.Rows.Add(parser.ReadFields())
             End While
         End Using
-        Return dwmData.Tables(0)
+        Return dsUsers.Tables(0)
     End Function
 
     Public Event ExportProgress()

@@ -159,7 +159,7 @@ Public Class frmLinkServer
         End If
 
         'Resize Window if txtbox is visible
-        ResizeWidnow(isLoginSuccess)
+        ResizeWindow(isLoginSuccess)
 
         'Local User
         LoadLocalShareUsers(ls.ShareUser)
@@ -171,7 +171,7 @@ Public Class frmLinkServer
     ''' <summary>
     ''' When not logged in, the form is 474 high, the tab control 400 and the Ok/Cancel row at 408.
     ''' </summary>
-    Private Sub ResizeWidnow(ByVal isValid As Boolean)
+    Private Sub ResizeWindow(ByVal isValid As Boolean)
         If Not isValid Then
             Me.Height = 474
             LinkserverTabControl.Height = Me.Height - 74

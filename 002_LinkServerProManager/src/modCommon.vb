@@ -10,8 +10,8 @@ Module modCommon
             ' Type.GetType with this assembly-qualified name resolves only when the strongly named
             ' EntityFramework assembly of exactly this version can be loaded. Otherwise it returns
             ' Nothing, the next line throws, and the empty Catch makes the whole call a no-op.
-            Dim tyOM50 As System.Type = Type.GetType("System.Data.Entity.Internal.LazyInternalContext, EntityFramework, Version=4.1.0.0, Culture=neutral, PublicKeyToken=b77a5c561934e089")
-            cachedModelsFld = tyOM50.GetField("CachedModels", Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
+            Dim tyLazyInternalContext As System.Type = Type.GetType("System.Data.Entity.Internal.LazyInternalContext, EntityFramework, Version=4.1.0.0, Culture=neutral, PublicKeyToken=b77a5c561934e089")
+            cachedModelsFld = tyLazyInternalContext.GetField("CachedModels", Reflection.BindingFlags.Public Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static)
             cachedModel = cachedModelsFld.GetValue(Nothing)
             ' Clear is invoked by reflection on the static CachedModels field, so contexts created
             ' afterwards rebuild their models instead of reusing the cached ones.
