@@ -674,7 +674,7 @@ Partial Public Class Main
     Private Sub mnuServiceStart_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mnuServiceStart.Click
         Dim index As Integer
         Dim pPath As String
-        Dim isLicensed As Boolean = False
+        Dim tmpVar As Boolean = False
 
         If lstView.SelectedItems.Count = 0 Then
             Exit Sub
@@ -694,12 +694,12 @@ Partial Public Class Main
 
             'Check license
             If Not CheckVersionLicense(True) Then
-                ' Leaves without installing. isLicensed stays False, so the status text is not
+                ' Leaves without installing. tmpVar stays False, so the status text is not
                 ' refreshed.
                 Exit Try
             End If
 
-            isLicensed = True
+            tmpVar = True
 
             ' When InstallService returns False the row keeps its previous status.
             If InstallService(m_services(index, 0), m_services(index, 1), m_services(index, 2), pPath) Then
@@ -723,7 +723,7 @@ Partial Public Class Main
         Call lstView_ItemSelectionChanged(Nothing, Nothing)
         Me.Cursor = Cursors.Default
 
-        If isLicensed Then
+        If tmpVar Then
             RefreshStatusText()
         End If
         ' 10000 ms = 10 s. _refreshTimerElapsed puts _refreshInterval back on the next tick.
